@@ -23,7 +23,7 @@ Partial Class DemoForm
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(DemoForm))
-        Me.SfcControl1 = New SFC_Control.SFC_Panl()
+        Me.SfcControl1 = New SFC_Control.SFC_Panle()
         Me.SfC_ActionTransm5 = New SFC_Control.SFC_ActionTransm()
         Me.SfC_ActionTransm3 = New SFC_Control.SFC_ActionTransm()
         Me.SfC_ActionTransm4 = New SFC_Control.SFC_ActionTransm()
@@ -67,7 +67,7 @@ Partial Class DemoForm
         'SfC_ActionTransm5
         '
         Me.SfC_ActionTransm5.BackColor = System.Drawing.Color.Transparent
-        Me.SfC_ActionTransm5.LineSelect = SFC_Control.BaseControl.LineType.Left
+        Me.SfC_ActionTransm5.LineSelect = SFC_Control.SFC_Base.LineType.Left
         Me.SfC_ActionTransm5.Location = New System.Drawing.Point(253, 221)
         Me.SfC_ActionTransm5.MaximumSize = New System.Drawing.Size(100, 79)
         Me.SfC_ActionTransm5.MinimumSize = New System.Drawing.Size(100, 79)
@@ -90,7 +90,7 @@ Partial Class DemoForm
         'SfC_ActionTransm3
         '
         Me.SfC_ActionTransm3.BackColor = System.Drawing.Color.Transparent
-        Me.SfC_ActionTransm3.LineSelect = SFC_Control.BaseControl.LineType.Right
+        Me.SfC_ActionTransm3.LineSelect = SFC_Control.SFC_Base.LineType.Right
         Me.SfC_ActionTransm3.Location = New System.Drawing.Point(162, 89)
         Me.SfC_ActionTransm3.MaximumSize = New System.Drawing.Size(100, 79)
         Me.SfC_ActionTransm3.MinimumSize = New System.Drawing.Size(100, 79)
@@ -113,7 +113,7 @@ Partial Class DemoForm
         'SfC_ActionTransm4
         '
         Me.SfC_ActionTransm4.BackColor = System.Drawing.Color.Transparent
-        Me.SfC_ActionTransm4.LineSelect = SFC_Control.BaseControl.LineType.Left
+        Me.SfC_ActionTransm4.LineSelect = SFC_Control.SFC_Base.LineType.Left
         Me.SfC_ActionTransm4.Location = New System.Drawing.Point(75, 221)
         Me.SfC_ActionTransm4.MaximumSize = New System.Drawing.Size(100, 79)
         Me.SfC_ActionTransm4.MinimumSize = New System.Drawing.Size(100, 79)
@@ -136,7 +136,7 @@ Partial Class DemoForm
         'SfC_TransmActTran1
         '
         Me.SfC_TransmActTran1.BackColor = System.Drawing.Color.Transparent
-        Me.SfC_TransmActTran1.LineSelect = SFC_Control.BaseControl.LineType.Right
+        Me.SfC_TransmActTran1.LineSelect = SFC_Control.SFC_Base.LineType.Right
         Me.SfC_TransmActTran1.Location = New System.Drawing.Point(233, 714)
         Me.SfC_TransmActTran1.MaximumSize = New System.Drawing.Size(100, 100)
         Me.SfC_TransmActTran1.MinimumSize = New System.Drawing.Size(100, 100)
@@ -159,7 +159,7 @@ Partial Class DemoForm
         'SfC_Finish1
         '
         Me.SfC_Finish1.BackColor = System.Drawing.Color.Transparent
-        Me.SfC_Finish1.LineSelect = SFC_Control.BaseControl.LineType.Left
+        Me.SfC_Finish1.LineSelect = SFC_Control.SFC_Base.LineType.Left
         Me.SfC_Finish1.Location = New System.Drawing.Point(89, 723)
         Me.SfC_Finish1.MaximumSize = New System.Drawing.Size(100, 46)
         Me.SfC_Finish1.MinimumSize = New System.Drawing.Size(100, 46)
@@ -182,7 +182,7 @@ Partial Class DemoForm
         'SfC_TransmAction3
         '
         Me.SfC_TransmAction3.BackColor = System.Drawing.Color.Transparent
-        Me.SfC_TransmAction3.LineSelect = SFC_Control.BaseControl.LineType.Right
+        Me.SfC_TransmAction3.LineSelect = SFC_Control.SFC_Base.LineType.Right
         Me.SfC_TransmAction3.Location = New System.Drawing.Point(162, 332)
         Me.SfC_TransmAction3.MaximumSize = New System.Drawing.Size(100, 79)
         Me.SfC_TransmAction3.MinimumSize = New System.Drawing.Size(100, 79)
@@ -205,7 +205,7 @@ Partial Class DemoForm
         'SfC_TransmAction2
         '
         Me.SfC_TransmAction2.BackColor = System.Drawing.Color.Transparent
-        Me.SfC_TransmAction2.LineSelect = SFC_Control.BaseControl.LineType.Left
+        Me.SfC_TransmAction2.LineSelect = SFC_Control.SFC_Base.LineType.Left
         Me.SfC_TransmAction2.Location = New System.Drawing.Point(233, 465)
         Me.SfC_TransmAction2.MaximumSize = New System.Drawing.Size(100, 79)
         Me.SfC_TransmAction2.MinimumSize = New System.Drawing.Size(100, 79)
@@ -228,7 +228,7 @@ Partial Class DemoForm
         'SfC_TransmAction1
         '
         Me.SfC_TransmAction1.BackColor = System.Drawing.Color.Transparent
-        Me.SfC_TransmAction1.LineSelect = SFC_Control.BaseControl.LineType.Left
+        Me.SfC_TransmAction1.LineSelect = SFC_Control.SFC_Base.LineType.Left
         Me.SfC_TransmAction1.Location = New System.Drawing.Point(89, 465)
         Me.SfC_TransmAction1.MaximumSize = New System.Drawing.Size(100, 79)
         Me.SfC_TransmAction1.MinimumSize = New System.Drawing.Size(100, 79)
@@ -251,7 +251,7 @@ Partial Class DemoForm
         'SfC_Init1
         '
         Me.SfC_Init1.BackColor = System.Drawing.Color.Transparent
-        Me.SfC_Init1.LineSelect = SFC_Control.BaseControl.LineType.Left
+        Me.SfC_Init1.LineSelect = SFC_Control.SFC_Base.LineType.Left
         Me.SfC_Init1.Location = New System.Drawing.Point(162, 20)
         Me.SfC_Init1.MaximumSize = New System.Drawing.Size(100, 46)
         Me.SfC_Init1.MinimumSize = New System.Drawing.Size(100, 46)
@@ -274,7 +274,7 @@ Partial Class DemoForm
         'SfC_ActionTransm2
         '
         Me.SfC_ActionTransm2.BackColor = System.Drawing.Color.Transparent
-        Me.SfC_ActionTransm2.LineSelect = SFC_Control.BaseControl.LineType.Left
+        Me.SfC_ActionTransm2.LineSelect = SFC_Control.SFC_Base.LineType.Left
         Me.SfC_ActionTransm2.Location = New System.Drawing.Point(233, 603)
         Me.SfC_ActionTransm2.MaximumSize = New System.Drawing.Size(100, 79)
         Me.SfC_ActionTransm2.MinimumSize = New System.Drawing.Size(100, 79)
@@ -297,7 +297,7 @@ Partial Class DemoForm
         'SFC_ActionTransm1
         '
         Me.SFC_ActionTransm1.BackColor = System.Drawing.Color.Transparent
-        Me.SFC_ActionTransm1.LineSelect = SFC_Control.BaseControl.LineType.Left
+        Me.SFC_ActionTransm1.LineSelect = SFC_Control.SFC_Base.LineType.Left
         Me.SFC_ActionTransm1.Location = New System.Drawing.Point(89, 603)
         Me.SFC_ActionTransm1.MaximumSize = New System.Drawing.Size(100, 79)
         Me.SFC_ActionTransm1.MinimumSize = New System.Drawing.Size(100, 79)
@@ -372,7 +372,7 @@ Partial Class DemoForm
 
     End Sub
 
-    Friend WithEvents SfcControl1 As SFC_Panl
+    Friend WithEvents SfcControl1 As SFC_Panle
     Friend WithEvents SFC_ActionTransm1 As SFC_ActionTransm
     Friend WithEvents SfC_ActionTransm2 As SFC_ActionTransm
     Friend WithEvents Button1 As Button

@@ -166,19 +166,19 @@ Public Class DemoForm
     Private Sub SfC_TransmAction1_MouseDown(sender As Object, e As MouseEventArgs) Handles SfC_TransmAction1.MouseDown
         ' A right-click counts only while this transition is in TransmUp. Clicks in other states
         ' are ignored.
-        If (e.Button = MouseButtons.Right AndAlso SfC_TransmAction1.State = BaseControl.StateType.TransmUp) Then
+        If (e.Button = MouseButtons.Right AndAlso SfC_TransmAction1.State = SFC_Base.StateType.TransmUp) Then
             Dim Index As Integer = SfcControl1.Controls.IndexOf(Me.SfC_TransmAction1)
             Transm(Index, 0) = True
         End If
     End Sub
     Private Sub SfC_TransmAction2_MouseDown(sender As Object, e As MouseEventArgs) Handles SfC_TransmAction2.MouseDown
-        If (e.Button = MouseButtons.Right AndAlso SfC_TransmAction2.State = BaseControl.StateType.TransmUp) Then
+        If (e.Button = MouseButtons.Right AndAlso SfC_TransmAction2.State = SFC_Base.StateType.TransmUp) Then
             Dim Index As Integer = SfcControl1.Controls.IndexOf(Me.SfC_TransmAction2)
             Transm(Index, 0) = True
         End If
     End Sub
     Private Sub SfC_TransmAction3_MouseDown(sender As Object, e As MouseEventArgs) Handles SfC_TransmAction3.MouseDown
-        If (e.Button = MouseButtons.Right AndAlso SfC_TransmAction3.State = BaseControl.StateType.TransmUp) Then
+        If (e.Button = MouseButtons.Right AndAlso SfC_TransmAction3.State = SFC_Base.StateType.TransmUp) Then
             Dim Index As Integer = SfcControl1.Controls.IndexOf(Me.SfC_TransmAction3)
             Transm(Index, 0) = True
         End If
@@ -188,11 +188,11 @@ Public Class DemoForm
     ''' ActionDown handler.
     ''' </summary>
     Private Sub SfC_TransmActTran1_MouseDown(sender As Object, e As MouseEventArgs) Handles SfC_TransmActTran1.MouseDown
-        If (e.Button = MouseButtons.Right AndAlso SfC_TransmActTran1.State = BaseControl.StateType.TransmUp) Then
+        If (e.Button = MouseButtons.Right AndAlso SfC_TransmActTran1.State = SFC_Base.StateType.TransmUp) Then
             Dim Index As Integer = SfcControl1.Controls.IndexOf(Me.SfC_TransmActTran1)
             Transm(Index, 0) = True
         End If
-        If (e.Button = MouseButtons.Right AndAlso SfC_TransmActTran1.State = BaseControl.StateType.TransmDown) Then
+        If (e.Button = MouseButtons.Right AndAlso SfC_TransmActTran1.State = SFC_Base.StateType.TransmDown) Then
             Dim Index As Integer = SfcControl1.Controls.IndexOf(Me.SfC_TransmActTran1)
             Transm(Index, 1) = True
         End If
@@ -200,33 +200,33 @@ Public Class DemoForm
 
     Private Sub SFC_ActionTransm1_MouseDown(sender As Object, e As MouseEventArgs) Handles SFC_ActionTransm1.MouseDown
         ' A right-click counts only while this step is Active.
-        If (e.Button = MouseButtons.Right AndAlso SFC_ActionTransm1.State = BaseControl.StateType.Active) Then
+        If (e.Button = MouseButtons.Right AndAlso SFC_ActionTransm1.State = SFC_Base.StateType.Active) Then
             Dim Index As Integer = SfcControl1.Controls.IndexOf(Me.SFC_ActionTransm1)
             Transm(Index, 0) = True
         End If
     End Sub
 
     Private Sub SfC_ActionTransm2_MouseDown(sender As Object, e As MouseEventArgs) Handles SfC_ActionTransm2.MouseDown
-        If (e.Button = MouseButtons.Right AndAlso SfC_ActionTransm2.State = BaseControl.StateType.Active) Then
+        If (e.Button = MouseButtons.Right AndAlso SfC_ActionTransm2.State = SFC_Base.StateType.Active) Then
             Dim Index As Integer = SfcControl1.Controls.IndexOf(Me.SfC_ActionTransm2)
             Transm(Index, 0) = True
         End If
     End Sub
 
     Private Sub SfC_ActionTransm3_MouseDown(sender As Object, e As MouseEventArgs) Handles SfC_ActionTransm3.MouseDown
-        If (e.Button = MouseButtons.Right AndAlso SfC_ActionTransm3.State = BaseControl.StateType.Active) Then
+        If (e.Button = MouseButtons.Right AndAlso SfC_ActionTransm3.State = SFC_Base.StateType.Active) Then
             Dim Index As Integer = SfcControl1.Controls.IndexOf(Me.SfC_ActionTransm3)
             Transm(Index, 0) = True
         End If
     End Sub
     Private Sub SfC_ActionTransm4_MouseDown(sender As Object, e As MouseEventArgs) Handles SfC_ActionTransm4.MouseDown
-        If (e.Button = MouseButtons.Right AndAlso SfC_ActionTransm4.State = BaseControl.StateType.Active) Then
+        If (e.Button = MouseButtons.Right AndAlso SfC_ActionTransm4.State = SFC_Base.StateType.Active) Then
             Dim Index As Integer = SfcControl1.Controls.IndexOf(Me.SfC_ActionTransm4)
             Transm(Index, 0) = True
         End If
     End Sub
     Private Sub SfC_ActionTransm5_MouseDown(sender As Object, e As MouseEventArgs) Handles SfC_ActionTransm5.MouseDown
-        If (e.Button = MouseButtons.Right AndAlso SfC_ActionTransm5.State = BaseControl.StateType.Active) Then
+        If (e.Button = MouseButtons.Right AndAlso SfC_ActionTransm5.State = SFC_Base.StateType.Active) Then
             Dim Index As Integer = SfcControl1.Controls.IndexOf(Me.SfC_ActionTransm5)
             Transm(Index, 0) = True
         End If
