@@ -399,6 +399,21 @@ Imports System.ComponentModel.Design
     End Property
 #End Region
 
+#Region "绘制方向选择"
+    <Browsable(True)>
+    <Description("绘制方向选择")>
+    <Category("流程控制")>
+    Public Property LineSelect As LineType
+        Get
+            Return OutDirSelect
+        End Get
+        Set(value As LineType)
+            InDirSelect = value
+            OutDirSelect = value
+        End Set
+    End Property
+#End Region
+
 #Region "常数值"
     ''' <summary>
     ''' 控件总宽度
