@@ -135,5 +135,12 @@ Public Class SFC_Action
 
     <Browsable(False), EditorBrowsable(EditorBrowsableState.Never)> _
 Public Property StopExAnchor() As SFC_Base
+        Get
+            Return MyBase.StopExAnchor
+        End Get
+        Set(value As SFC_Base)
+            MyBase.StopExAnchor = value
+        End Set
+    End Property
 
 End Class

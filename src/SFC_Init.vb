@@ -41,13 +41,12 @@ Public Event StopExActive(ByVal sender As Object)
     <Browsable(False)> _
     <EditorBrowsable(EditorBrowsableState.Never)> Public Property StopExAnchor() As SFC_Base
         Get
-            Return _StopExAnchor
+            Return MyBase.StopExAnchor
         End Get
         Set(ByVal Value As SFC_Base)
-            _StopExAnchor = Value
+            MyBase.StopExAnchor = Value
         End Set
     End Property
-    Private _StopExAnchor As SFC_Base
 
     Private _InAnchorRegion As Rectangle
     ''' <summary>

@@ -8,7 +8,6 @@ Imports System.ComponentModel
 
     <Browsable(False)> _
     Public Event StopExActive(ByVal sender As Object)
-    Private _StopExAnchor As SFC_Base
     Private _MarkUpRegion As System.Drawing.Rectangle
     Private _MarkDownRegion As System.Drawing.Rectangle
     Private _TransmUpRegion As System.Drawing.Rectangle
@@ -17,10 +16,10 @@ Imports System.ComponentModel
     <Browsable(False)> _
     <EditorBrowsable(EditorBrowsableState.Never)> Public Property StopExAnchor() As SFC_Base
         Get
-            Return _StopExAnchor
+            Return MyBase.StopExAnchor
         End Get
         Set(ByVal Value As SFC_Base)
-            _StopExAnchor = Value
+            MyBase.StopExAnchor = Value
         End Set
     End Property
 
