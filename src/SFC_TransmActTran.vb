@@ -195,69 +195,6 @@ Public Class SFC_TransmActTran
     End Sub
 
     ''' <summary>
-    ''' Stops early and jumps to the last output slot. If that slot is Nothing, no TypeOf test
-    ''' matches and no successor is activated, but predecessors are still reset.
-    ''' </summary>
-    Private Sub SFC_TransmActTran_StopExActive(sender As Object) Handles Me.StopEx
-        State = StateType.Complete
-        For InAnchorNum As Integer = 0 To InAnchor.Count - 1
-            For OutAnchorNum As Integer = 0 To InAnchor(InAnchorNum).MyOutAnchor.Length - 1
-                Select Case InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is Nothing
-                    Case False
-                        Select Case InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is Me
-                            Case True
-                                InAnchor(InAnchorNum).OutState(OutAnchorNum) = StateType.Idle
-                                Continue For
-                        End Select
-                        Select Case TypeOf InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is SFC_Base
-                            Case True
-                                InAnchor(InAnchorNum).OutState(OutAnchorNum) = StateType.Idle
-                                InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum).State = StateType.Idle
-                        End Select
-                End Select
-            Next
-        Next
-        Select Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_TransmAction
-            Case True
-                Dim tmp As SFC_TransmAction = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_TransmAction)
-                OutState(MyOutAnchor.Length - 1) = StateType.Complete
-                Select Case Num > tmp.Num
-                    Case True
-                        tmp.OnActive()
-                    Case False
-                        tmp.State = StateType.Active
-                End Select
-            Case False
-                Select Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_TransmActTran
-                    Case True
-                        Dim tmp As SFC_TransmActTran = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_TransmActTran)
-                        OutState(MyOutAnchor.Length - 1) = StateType.Complete
-                        Select Case Num > tmp.Num
-                            Case True
-                                tmp.OnActive()
-                            Case False
-                                tmp.State = StateType.Active
-                        End Select
-                    Case False
-                        Select Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_Base
-                            Case True
-                                Dim tmp As SFC_Base = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_Base)
-                                OutState(MyOutAnchor.Length - 1) = StateType.Complete
-                                Select Case Num > tmp.Num
-                                    Case True
-                                        tmp.OnActive()
-                                    Case False
-                                        tmp.State = StateType.Active
-                                End Select
-                        End Select
-                End Select
-        End Select
-        For InAnchorNum As Integer = 0 To InAnchor.Count - 1
-            InAnchor(InAnchorNum).State = StateType.Idle
-        Next
-    End Sub
-
-    ''' <summary>
     ''' Hands control to every output slot except the last, which is kept for the stop target. With
     ''' one slot the loop runs zero times. Empty slots match no type and are skipped.
     ''' </summary>

@@ -74,6 +74,7 @@ Public Class SFC_TransmAction
     End Sub
 
     Private Sub SFC_TransmAction_StopExActive(sender As Object) Handles MyBase.StopEx
+        If MyOutAnchor(MyOutAnchor.Length - 1) Is Nothing Then Exit Sub
 
         State = StateType.Complete
 
