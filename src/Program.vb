@@ -1,5 +1,5 @@
 ''' <summary>
-''' 程序入口：打开演示窗体。
+''' Start of the program: opens the demo window.
 ''' </summary>
 Module Program
     Sub Main()

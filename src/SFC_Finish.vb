@@ -1,5 +1,6 @@
 ''' <summary>
-''' 结束站点：激活时整个流程结束，所有站点及连线回到空闲，并发出面板的停止事件。
+''' End step: when activated the run is over. Every step and link goes back to Idle, and the
+''' panel raises its StopEvent.
 ''' </summary>
 <System.ComponentModel.DefaultEvent("Active")> _
 Public Class SFC_Finish

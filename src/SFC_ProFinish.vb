@@ -1,5 +1,6 @@
 ''' <summary>
-''' 暂停后结束站点：激活时如SFC_Action一样完成，然后面板进入ProStop并发出停止事件。
+''' End-after-pause step: when activated it completes as SFC_Action does, then leaves the panel in
+''' ProStop and raises its StopEvent.
 ''' </summary>
 <System.ComponentModel.DefaultEvent("Active")> _
 Public Class SFC_ProFinish

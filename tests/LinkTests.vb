@@ -45,6 +45,8 @@ Public Class LinkTests
         a.OutAnchor1 = ta
         Assert.Null(a.OutAnchor)
         Assert.Empty(b.InAnchor)
+        a.OutAnchor1 = ta
+        Assert.Equal(1, ta.InAnchor.Count)
         a.OutAnchor2 = tat
         Assert.Same(ta, a.OutAnchor1)
         a.OutAnchor3 = c

@@ -74,7 +74,7 @@ Public Class PanelTests
     End Function
 
     <Fact>
-    Public Sub RunControl_StartWaitResumeStopRestart()
+    Public Sub RunControl_StartWaitResumeStop()
         Dim at As SFC_ActionTransm = Nothing
         Dim p = Held(at)
         Dim changes As New List(Of RunState)
@@ -93,13 +93,11 @@ Public Class PanelTests
         p.Stop()
         Assert.Equal(StateType.Idle, at.State)
         Assert.All(p.InitControl(0).OutState, Sub(s) Assert.Equal(StateType.Idle, s))
-        p.Restart()
-        Assert.Equal(StateType.Active, p.InitControl(0).State)
-        Assert.Equal({RunState.Run, RunState.Wait, RunState.Run, RunState.Stop, RunState.Run}, changes.ToArray())
+        Assert.Equal({RunState.Run, RunState.Wait, RunState.Run, RunState.Stop}, changes.ToArray())
     End Sub
 
     <Fact>
-    Public Sub RunControl_Rules()
+    Public Sub RunControl_NothingStartsUnchecked_WaitOnlyFromRun_ResumeFromErr_RestartResets()
         Dim at As SFC_ActionTransm = Nothing
         Dim p = Held(at)
         p.Start()

@@ -1,6 +1,6 @@
 Namespace Dog
 ''' <summary>
-''' CheckKey的校验数据：500行×1列，每格16字节，创建时填充。
+''' Challenge data for CheckKey: 500 rows by one column of 16-byte blocks, filled when made.
 ''' </summary>
 Friend Class EncryptionArray
     Friend ReadOnly encryptionArray(499, 0)() As Byte
