@@ -615,9 +615,10 @@ Public MustInherit Class BaseControl
             ' empty slot), a link to itself, or any link into an SFC_Init.
             Case value Is MyOutAnchor(Num), value Is Me, TypeOf value Is SFC_Init
             Case value Is Nothing
-                ' This block is removed from the old target's InAnchor before the slot is cleared.
-                ' In the reverse order the old target would no longer be reachable.
-                If MyOutAnchor(Num) IsNot Nothing AndAlso MyOutAnchor(Num).InAnchor.Contains(Me) Then
+                ' This block is removed from the old target's InAnchor before the slot is cleared,
+                ' unless another slot still links it. In the reverse order the old target would no
+                ' longer be reachable.
+                If MyOutAnchor(Num) IsNot Nothing AndAlso Array.IndexOf(MyOutAnchor, MyOutAnchor(Num)) = Array.LastIndexOf(MyOutAnchor, MyOutAnchor(Num)) Then
                     MyOutAnchor(Num).InAnchor.Remove(Me)
                 End If
                 MyOutAnchor(Num) = value
@@ -632,8 +633,11 @@ Public MustInherit Class BaseControl
                             Exit Sub
                     End Select
                 Next
+                AddControl(Nothing, Num)
                 MyOutAnchor(Num) = value
-                MyOutAnchor(Num).InAnchor.Add(Me)
+                If Not MyOutAnchor(Num).InAnchor.Contains(Me) Then
+                    MyOutAnchor(Num).InAnchor.Add(Me)
+                End If
                 ' Every other slot 0 to 9 is unlinked through its property setter. That setter
                 ' runs AddControl(Nothing, i), so the target's InAnchor is updated too. Slot Num
                 ' is skipped, so the link just made survives. When Num is 10, all ten normal slots
@@ -675,8 +679,11 @@ Public MustInherit Class BaseControl
                             Exit Sub
                     End Select
                 Next
+                AddControl(Nothing, Num)
                 MyOutAnchor(Num) = value
-                MyOutAnchor(Num).InAnchor.Add(Me)
+                If Not MyOutAnchor(Num).InAnchor.Contains(Me) Then
+                    MyOutAnchor(Num).InAnchor.Add(Me)
+                End If
                 For i As Integer = 0 To MyOutAnchor.Length - 2
                     If i <> Num Then
                         Select Case True
@@ -696,6 +703,7 @@ Public MustInherit Class BaseControl
                             Exit Sub
                     End Select
                 Next
+                AddControl(Nothing, Num)
                 MyOutAnchor(Num) = value
                 ' Guarded with Contains so that linking the same target from a second slot does
                 ' not list this block twice in its InAnchor.

@@ -1675,10 +1675,10 @@ Imports System.ComponentModel.Design
             ' nothing, not even the panel check. Init steps never gain predecessors this way.
             Case value Is MyOutAnchor(Num), value Is Me, TypeOf value Is SFC_Init
 
-            ' To unlink, this control is first removed from the old target's predecessor list and
-            ' then the slot is cleared, so both sides stay consistent.
+            ' To unlink, this control is first removed from the old target's predecessor list, unless
+            ' another slot still links it, and then the slot is cleared, so both sides stay consistent.
             Case value Is Nothing
-                If MyOutAnchor(Num) IsNot Nothing AndAlso MyOutAnchor(Num).InAnchor.Contains(Me) Then MyOutAnchor(Num).InAnchor.Remove(Me) '若值已存在则从子序列中移除父序列为自身
+                If MyOutAnchor(Num) IsNot Nothing AndAlso Array.IndexOf(MyOutAnchor, MyOutAnchor(Num)) = Array.LastIndexOf(MyOutAnchor, MyOutAnchor(Num)) Then MyOutAnchor(Num).InAnchor.Remove(Me) '若值已存在则从子序列中移除父序列为自身
                 MyOutAnchor(Num) = value
                 Panl?.OnCheckEvent()
             ' Only one end step per control: if any ordinary slot already holds a Finish or
@@ -1692,8 +1692,9 @@ Imports System.ComponentModel.Design
                     End Select
                 Next
                 '遍历完成
+                AddControl(Nothing, Num)
                 MyOutAnchor(Num) = value
-                MyOutAnchor(Num).InAnchor.Add(Me)
+                If MyOutAnchor(Num).InAnchor.Contains(Me) = False Then MyOutAnchor(Num).InAnchor.Add(Me)
                 ' Clear every other ordinary slot through its property, so each removal also goes
                 ' through AddControl(Nothing, I) and unlinks the back-reference. With Num = 10 all
                 ' ten ordinary outputs are cleared.
@@ -1735,8 +1736,9 @@ Imports System.ComponentModel.Design
                     End Select
                 Next
                 '遍历完成
+                AddControl(Nothing, Num)
                 MyOutAnchor(Num) = value
-                MyOutAnchor(Num).InAnchor.Add(Me)
+                If MyOutAnchor(Num).InAnchor.Contains(Me) = False Then MyOutAnchor(Num).InAnchor.Add(Me)
                 '清除其余非传输类输出锚点
                 For I As Integer = 0 To MyOutAnchor.Length - 2
                     If I = Num Then Continue For '自身所在下标忽略
@@ -1762,6 +1764,7 @@ Imports System.ComponentModel.Design
                             Exit Sub
                     End Select
                 Next
+                AddControl(Nothing, Num)
                 MyOutAnchor(Num) = value
                 ' The Contains guard stops a repeated link from adding this control twice to the
                 ' target's predecessor list.

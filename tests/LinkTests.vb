@@ -8,6 +8,11 @@ Public Class LinkTests
         a.OutAnchor3 = Nothing
         Assert.Null(a.OutAnchor3)
         Assert.Empty(b.InAnchor)
+        Dim c = Make(Of SFC_Action)("C")
+        a.OutAnchor = b
+        a.OutAnchor = c
+        Assert.Empty(b.InAnchor)
+        Assert.Equal({a}, c.InAnchor.ToArray())
     End Sub
 
     <Fact>
