@@ -21,6 +21,7 @@ Public Class BaseDesigner
                 svc.Adorners.Remove(myAdorner)
             End If
         End If
+        MyBase.Dispose(disposing)
     End Sub
 
     Public Overrides Sub Initialize(component As System.ComponentModel.IComponent)
@@ -306,57 +307,57 @@ Public Class BaseGlyph
                                                 ' descriptor instead of a plain assignment. That way
                                                 ' the change goes through TypeDescriptor, where the
                                                 ' designer can observe component property changes.
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor")
                                                 ' Exit Select leaves only the inner Select. When the
                                                 ' property is not found, the descriptor write is
                                                 ' skipped and the slot stays cleared.
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor, Object))
+                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor, Object))
                                             Case 1
                                                 parent.OutControl.OutAnchor1 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor1")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor1")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor1, Object))
+                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor1, Object))
                                             Case 2
                                                 parent.OutControl.OutAnchor2 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor2")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor2")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor2, Object))
+                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor2, Object))
                                             Case 3
                                                 parent.OutControl.OutAnchor3 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor3")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor3")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor3, Object))
+                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor3, Object))
                                             Case 4
                                                 parent.OutControl.OutAnchor4 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor4")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor4")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor4, Object))
+                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor4, Object))
                                             Case 5
                                                 parent.OutControl.OutAnchor5 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor5")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor5")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor5, Object))
+                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor5, Object))
                                             Case 6
                                                 parent.OutControl.OutAnchor6 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor6")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor6")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor6, Object))
+                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor6, Object))
                                             Case 7
                                                 parent.OutControl.OutAnchor7 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor7")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor7")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor7, Object))
+                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor7, Object))
                                             Case 8
                                                 parent.OutControl.OutAnchor8 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor8")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor8")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor8, Object))
+                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor8, Object))
                                             Case 9
                                                 parent.OutControl.OutAnchor9 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor9")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor9")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor9, Object))
+                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor9, Object))
                                         End Select
                                     ' This control is not yet in a numbered slot, so it is
                                     ' placed in the first empty one. If every numbered slot is
@@ -367,56 +368,56 @@ Public Class BaseGlyph
                                                 Select Case i
                                                     Case 0
                                                         parent.OutControl.OutAnchor = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor")
                                                         ' When the property is not found, the link is kept
                                                         ' but no descriptor write is made.
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor, Object))
+                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor, Object))
                                                     Case 1
                                                         parent.OutControl.OutAnchor1 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor1")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor1")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor1, Object))
+                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor1, Object))
                                                     Case 2
                                                         parent.OutControl.OutAnchor2 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor2")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor2")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor2, Object))
+                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor2, Object))
                                                     Case 3
                                                         parent.OutControl.OutAnchor3 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor3")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor3")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor3, Object))
+                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor3, Object))
                                                     Case 4
                                                         parent.OutControl.OutAnchor4 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor4")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor4")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor4, Object))
+                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor4, Object))
                                                     Case 5
                                                         parent.OutControl.OutAnchor5 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor5")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor5")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor5, Object))
+                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor5, Object))
                                                     Case 6
                                                         parent.OutControl.OutAnchor6 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor6")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor6")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor6, Object))
+                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor6, Object))
                                                     Case 7
                                                         parent.OutControl.OutAnchor7 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor7")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor7")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor7, Object))
+                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor7, Object))
                                                     Case 8
                                                         parent.OutControl.OutAnchor8 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor8")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor8")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor8, Object))
+                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor8, Object))
                                                     Case 9
                                                         parent.OutControl.OutAnchor9 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("OutAnchor9")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor9")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(control, Object), CType(control.OutAnchor9, Object))
+                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor9, Object))
                                                 End Select
                                                 ' Stops after the first empty slot is filled, so one
                                                 ' mouse-up makes at most one link.
@@ -444,15 +445,15 @@ Public Class BaseGlyph
                                 Select Case True
                                     Case (parent.OutControl.MyOutAnchor(10) Is control)
                                         parent.OutControl.StopExAnchor = Nothing
-                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("StopExAnchor")
+                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("StopExAnchor")
                                         If (propertyDescriptor IsNot Nothing) Then
-                                            propertyDescriptor.SetValue(CType(control, Object), CType(control.StopExAnchor, Object))
+                                            propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.StopExAnchor, Object))
                                         End If
                                     Case (parent.OutControl.MyOutAnchor(10) Is Nothing)
                                         parent.OutControl.StopExAnchor = control
-                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(control, Object))("StopExAnchor")
+                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("StopExAnchor")
                                         If (propertyDescriptor IsNot Nothing) Then
-                                            propertyDescriptor.SetValue(CType(control, Object), CType(control.StopExAnchor, Object))
+                                            propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.StopExAnchor, Object))
                                         End If
 
                                 End Select

@@ -78,12 +78,16 @@ Public Class LinkTests
     ''' calls last throws after the link is edited.
     ''' </summary>
     <Fact>
-    Public Sub DesignerDrag_LinksOrUnlinksWithTheLeftButton_AndSetsTheStopLinkWithTheRight()
+    Public Sub DesignerDrag_LinksOrUnlinksWithTheLeftButton_SetsTheStopLinkWithTheRight_AndReportsTheSourcesChange()
         Dim a = Make(Of SFC_Action)("A"), b = Make(Of SFC_Action)("B")
         Dim p = Panel(a, b)
         Dim type = GetType(BaseGlyph).GetNestedType("BaseBehavior", Reflection.BindingFlags.NonPublic)
         Dim behavior As Design.Behavior.Behavior = Runtime.Serialization.FormatterServices.GetUninitializedObject(type)
         type.GetField("control", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(behavior, b)
+        Dim reported As New List(Of Object)
+        For Each name In {"OutAnchor", "StopExAnchor"}
+            ComponentModel.TypeDescriptor.GetProperties(a)(name).AddValueChanged(a, Sub(sender, e) reported.Add(sender))
+        Next
         For Each button In {MouseButtons.Left, MouseButtons.Left, MouseButtons.Right}
             p.OutControl = a
             p.InControl = b
@@ -97,5 +101,6 @@ Public Class LinkTests
         Next
         Assert.Null(a.OutAnchor)
         Assert.Same(b, CType(a, SFC_Base).StopExAnchor)
+        Assert.Equal({a, a, a}, reported.ToArray())
     End Sub
 End Class
