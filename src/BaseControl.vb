@@ -1202,22 +1202,22 @@ Public MustInherit Class BaseControl
                         ptText.Y = rectText.Y
                     Case ContentAlignment.MiddleLeft
                         ptText.X = rectText.X
-                        ptText.Y = rectText.Y + (Height - sizeText.Height) / 2
+                        ptText.Y = rectText.Y + (rectText.Height - sizeText.Height) / 2
                     Case ContentAlignment.MiddleCenter
                         ptText.X = rectText.X + (rectText.Width - sizeText.Width) / 2
                         ptText.Y = rectText.Y + (rectText.Height - sizeText.Height) / 2
                     Case ContentAlignment.MiddleRight
                         ptText.X = (rectText.X + rectText.Width) - sizeText.Width
-                        ptText.Y = rectText.Y + (Height - sizeText.Height) / 2
+                        ptText.Y = rectText.Y + (rectText.Height - sizeText.Height) / 2
                     Case ContentAlignment.BottomLeft
                         ptText.X = rectText.X
-                        ptText.Y = (rectText.Y + Height) - sizeText.Height - 8.0F - 1.0F
+                        ptText.Y = (rectText.Y + rectText.Height) - sizeText.Height
                     Case ContentAlignment.BottomCenter
                         ptText.X = rectText.X + (rectText.Width - sizeText.Width) / 2
-                        ptText.Y = (rectText.Y + Height) - sizeText.Height - 8.0F - 1.0F
+                        ptText.Y = (rectText.Y + rectText.Height) - sizeText.Height
                     Case ContentAlignment.BottomRight
                         ptText.X = (rectText.X + rectText.Width) - sizeText.Width
-                        ptText.Y = (rectText.Y + Height) - sizeText.Height - 8.0F - 1.0F
+                        ptText.Y = (rectText.Y + rectText.Height) - sizeText.Height
                 End Select
                 Using textBrush As New SolidBrush(lineColor)
                     e.Graphics.DrawString(Text, Font, textBrush, ptText)

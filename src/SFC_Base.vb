@@ -1417,22 +1417,22 @@ Imports System.ComponentModel.Design
                         TextPoint.Y = TextRegion.Y
                     Case ContentAlignment.MiddleLeft
                         TextPoint.X = TextRegion.X
-                        TextPoint.Y = TextRegion.Y + (Height - TextSize.Height) / 2
+                        TextPoint.Y = TextRegion.Y + (TextRegion.Height - TextSize.Height) / 2
                     Case ContentAlignment.MiddleCenter
                         TextPoint.X = TextRegion.X + (TextRegion.Width - TextSize.Width) / 2
                         TextPoint.Y = TextRegion.Y + (TextRegion.Height - TextSize.Height) / 2
                     Case ContentAlignment.MiddleRight
                         TextPoint.X = TextRegion.X + TextRegion.Width - TextSize.Width
-                        TextPoint.Y = TextRegion.Y + (Height - TextSize.Height) / 2
+                        TextPoint.Y = TextRegion.Y + (TextRegion.Height - TextSize.Height) / 2
                     Case ContentAlignment.BottomLeft
                         TextPoint.X = TextRegion.X
-                        TextPoint.Y = TextRegion.Y + Height - TextSize.Height - AnchorWidth - 1
+                        TextPoint.Y = TextRegion.Y + TextRegion.Height - TextSize.Height
                     Case ContentAlignment.BottomCenter
                         TextPoint.X = TextRegion.X + (TextRegion.Width - TextSize.Width) / 2
-                        TextPoint.Y = TextRegion.Y + Height - TextSize.Height - AnchorWidth - 1
+                        TextPoint.Y = TextRegion.Y + TextRegion.Height - TextSize.Height
                     Case ContentAlignment.BottomRight
                         TextPoint.X = TextRegion.X + TextRegion.Width - TextSize.Width
-                        TextPoint.Y = TextRegion.Y + Height - TextSize.Height - AnchorWidth - 1
+                        TextPoint.Y = TextRegion.Y + TextRegion.Height - TextSize.Height
                 End Select
                 Using TB As New SolidBrush(MyColor)
                     e.Graphics.DrawString(Text, Font, TB, TextPoint)

@@ -50,6 +50,21 @@ Public Class ViewTests
     End Sub
 
     <Fact>
+    Public Sub Drawing_MiddleAndBottomAlignedTextStaysInsideTheBody()
+        For Each align In {ContentAlignment.MiddleLeft, ContentAlignment.BottomLeft}
+            Dim a = Make(Of SFC_Action)("WWW")
+            a.TextAlign = align
+            Dim body = a.MainRegion
+            Using b As New Bitmap(a.Width, a.Height), g = Graphics.FromImage(b)
+                g.Clear(Color.White)
+                a.DrawToBitmap(b, New Rectangle(0, 0, a.Width, a.Height))
+                Dim textRows = Enumerable.Range(0, a.Height).Where(Function(y) Enumerable.Range(3, 30).Any(Function(x) Dark(b.GetPixel(x, y))))
+                Assert.All(textRows, Sub(y) Assert.InRange(y, body.Top, body.Bottom))
+            End Using
+        Next
+    End Sub
+
+    <Fact>
     Public Sub Mouse_LeftDragMovesAStepInsideThePanel_AndADoubleClickOnAnAnchorFlipsItsLabelSide()
         Dim a = Make(Of SFC_Action)("A")
         Dim p = Panel(a)
