@@ -32,9 +32,10 @@ Public Class DemoForm
     End Sub
 
     Private Sub SFC_Form_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
-        ' The timer is stopped before the chart, so no new tick calls Work once the chart is
-        ' stopped.
+        ' The timer is stopped and disposed before the chart is stopped, so a tick still inside
+        ' Work cannot start it again and no new tick calls Work once the chart is stopped.
         t.Stop()
+        t.Dispose()
         SfcControl1.Stop()
     End Sub
 

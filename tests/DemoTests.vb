@@ -18,6 +18,22 @@ Public Class DemoTests
     End Sub
 
     <Fact>
+    Public Sub ClosingTheWindow_KeepsTheTimerStopped_WhenATickEndsAfterIt()
+        Using f As New DemoForm()
+            Dim t As New Timers.Timer(20), ticks = 0
+            AddHandler t.Elapsed, Sub() ticks += 1
+            GetType(DemoForm).GetField("t", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(f, t)
+            Raise(f, "SFC_Form_FormClosed", f, New FormClosedEventArgs(CloseReason.UserClosing))
+            Try
+                f.Time()
+            Catch ex As ObjectDisposedException
+            End Try
+            Threading.Thread.Sleep(200)
+            Assert.Equal(0, ticks)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RightClick_CompletesTheWaitingPhaseOnTheStepsNextEvent()
         Using f As New DemoForm()
             Dim s = f.SFC_ActionTransm1
