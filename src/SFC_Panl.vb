@@ -272,7 +272,7 @@ Public Class SFC_Panl
                     e.Graphics.FillRectangle(DarkenBrush, New Rectangle(0, 0, Me.Width, CInt(TextSize.Height + 1)))
                 End Using
             Case RunStateType.Wait
-                ' StateColorCheck alternates only in Wait, so the bar blinks between inverse and
+                ' StateColorCheck alternates in Wait and Err, so the bar blinks between inverse and
                 ' green.
                 If StateColorCheck Then
                     Using DarkenBrush As New SolidBrush(Color.FromArgb(255, 255 - Me.BackColor.R, 255 - Me.BackColor.G, 255 - Me.BackColor.B))
@@ -284,7 +284,8 @@ Public Class SFC_Panl
                     End Using
                 End If
             Case RunStateType.Err
-                ' The timer forces StateColorCheck False outside Wait, so Err does not blink.
+                ' The timer alternates StateColorCheck in Err too, so the bar blinks between
+                ' inverse and red.
                 If StateColorCheck Then
                     Using DarkenBrush As New SolidBrush(Color.FromArgb(255, 255 - Me.BackColor.R, 255 - Me.BackColor.G, 255 - Me.BackColor.B))
                         e.Graphics.FillRectangle(DarkenBrush, New Rectangle(0, 0, Me.Width, CInt(TextSize.Height + 1)))
@@ -359,6 +360,7 @@ Public Class SFC_Panl
                                 p.Width = 1
                         End Select
                         If .OutAnchorPos.Y <= cc.InAnchorPos.Y Then
+                            Path?.Dispose()
                             Path = New Drawing2D.GraphicsPath
                             PathList.Clear()
                             PathList.Add(.OutAnchorPos)
@@ -385,6 +387,7 @@ Public Class SFC_Panl
                             ' horizontally.
                             If (.OutAnchorPos.Y - cc.InAnchorPos.Y) < .Height / 2 Then
                                 If Math.Abs(.OutAnchorPos.X - cc.InAnchorPos.X) < 200 Then
+                                    Path?.Dispose()
                                     Path = New Drawing2D.GraphicsPath
                                     PathList.Clear()
                                     PathList.Add(.OutAnchorPos)
@@ -1007,9 +1010,9 @@ Public Class SFC_Panl
         Try
             If Me.Visible AndAlso Me.Width > 0 AndAlso Me.Height > 0 Then
                 Select Case State
-                    Case RunStateType.Wait
-                        ' Only Wait toggles the bar color on each 500 ms tick. Every other state
-                        ' forces it off, so Err stays solid red.
+                    Case RunStateType.Wait, RunStateType.Err
+                        ' Only Wait and Err toggle the bar color on each 500 ms tick. Every other
+                        ' state forces it off.
                         StateColorCheck = Not StateColorCheck
                     Case Else
                         StateColorCheck = False

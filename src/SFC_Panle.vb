@@ -155,7 +155,7 @@ Imports SFC_Control.Dog
                     e.Graphics.FillRectangle(SB, New Rectangle(0, 0, Width, Size.Height + 1))
                 End Using
             Case RunStateType.Wait
-                ' StateColorCheck is flipped by Timer1_Tick only in Wait, so the bar alternates
+                ' StateColorCheck is flipped by Timer1_Tick in Wait and Err, so the bar alternates
                 ' between these two colours every 500 ms.
                 If StateColorCheck Then
                     Using SB As New SolidBrush(Color.FromArgb(255, 255 - BackColor.R, 255 - BackColor.G, 255 - BackColor.B))
@@ -229,6 +229,7 @@ Imports SFC_Control.Dog
                         ' The target lies at or below the source, so the route goes down, across
                         ' and down again.
                         If 1 = If(c.OutAnchorPos.Y <= c2.InAnchorPos.Y, 1, 0) Then
+                            Path?.Dispose()
                             Path = New GraphicsPath          '路径
                             PointList.Clear()
                             PointList.Add(c.OutAnchorPos)
@@ -259,6 +260,7 @@ Imports SFC_Control.Dog
                             ' middle X.
                             If (c.OutAnchorPos.Y - c2.InAnchorPos.Y) < c.Height / 2 Then
                                 If Math.Abs(c.OutAnchorPos.X - c2.InAnchorPos.X) < 200 Then
+                                    Path?.Dispose()
                                     Path = New GraphicsPath          '路径
                                     PointList.Clear()
                                     PointList.Add(c.OutAnchorPos)
@@ -926,7 +928,7 @@ Imports SFC_Control.Dog
             ' No repaint while hidden or zero-sized.
             If Me.Visible AndAlso Width > 0 AndAlso Height > 0 Then
                 Select Case State
-                    Case RunStateType.Wait
+                    Case RunStateType.Wait, RunStateType.Err
                         StateColorCheck = Not StateColorCheck
                     Case Else
                         StateColorCheck = False
