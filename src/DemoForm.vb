@@ -6,7 +6,7 @@ Public Class DemoForm
 
     Dim t As System.Timers.Timer
 
-    Sub SFC_Form_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+    Sub DemoForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         ' This timer is created in code with no SynchronizingObject, so Elapsed fires on a
         ' thread-pool thread and Work runs off the UI thread every 20 ms.
         t = New System.Timers.Timer(20)
@@ -31,7 +31,7 @@ Public Class DemoForm
         t.Start()
     End Sub
 
-    Private Sub SFC_Form_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub DemoForm_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
         ' The timer is stopped and disposed before the chart is stopped, so a tick still inside
         ' Work cannot start it again and no new tick calls Work once the chart is stopped.
         t.Stop()

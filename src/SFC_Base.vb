@@ -908,7 +908,7 @@ Imports System.ComponentModel.Design
     ''' Draws from the same region properties used for hit testing, so a change there moves both the
     ''' drawing and the clickable area. A selected step is drawn BlueViolet whatever its state.
     ''' </summary>
-    Private Sub BaseControl_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
+    Private Sub SFC_Base_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         Try
             Dim P As PointF
             Dim R, R1 As Rectangle
@@ -1447,7 +1447,7 @@ Imports System.ComponentModel.Design
 #End Region
 
 #Region "移动绘制"
-    Private Sub BaseControl_Move(sender As Object, e As EventArgs) Handles Me.Move
+    Private Sub SFC_Base_Move(sender As Object, e As EventArgs) Handles Me.Move
         '空面板退出，否则会报错
         If Parent Is Nothing Then Exit Sub
         ' Keeps the control inside the parent and at least 20 pixels from the top. Setting
@@ -1467,7 +1467,7 @@ Imports System.ComponentModel.Design
 #End Region
 
 #Region "鼠标移动"
-    Private Sub BaseControl_MouseMove(sender As Object, e As MouseEventArgs) Handles Me.MouseMove
+    Private Sub SFC_Base_MouseMove(sender As Object, e As MouseEventArgs) Handles Me.MouseMove
         If e.Button = MouseButtons.Left AndAlso IsSelect Then
             ' mouse_offset is minus the press point inside the control. Adding it turns the
             ' cursor's screen position into the new top-left corner.
@@ -1479,7 +1479,7 @@ Imports System.ComponentModel.Design
                 ClientPoint = Parent?.PointToClient(MyPoint)    '找到移动后鼠标在窗体中的相对位置
                 ' Each axis is accepted separately: at an edge the blocked axis stays put while
                 ' the other keeps following the cursor. The top limit of 20 matches
-                ' BaseControl_Move.
+                ' SFC_Base_Move.
                 If ClientPoint.X >= 0 AndAlso ClientPoint.X + Width <= Parent.Width Then
                     Pre.X = ClientPoint.X
                 End If
@@ -1496,7 +1496,7 @@ Imports System.ComponentModel.Design
 #End Region
 
 #Region "鼠标按下"
-    Private Sub BaseControl_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
+    Private Sub SFC_Base_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
         ' Stored for any button; only a left press changes the selection flags.
         mouse_offset = New Point(-e.X, -e.Y)  '偏移设置
         If e.Button = MouseButtons.Left Then
@@ -1536,7 +1536,7 @@ Imports System.ComponentModel.Design
 #End Region
 
 #Region "鼠标松开"
-    Private Sub BaseControl_MouseUp(sender As Object, e As MouseEventArgs) Handles Me.MouseUp
+    Private Sub SFC_Base_MouseUp(sender As Object, e As MouseEventArgs) Handles Me.MouseUp
         ' Releasing the button, losing focus or leaving the control all drop the selection, so a
         ' drag ends with the press.
         IsSelect = False
@@ -1546,7 +1546,7 @@ Imports System.ComponentModel.Design
 #End Region
 
 #Region "鼠标双击"
-    Private Sub BaseControl_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles Me.MouseDoubleClick
+    Private Sub SFC_Base_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles Me.MouseDoubleClick
         If e.Button = MouseButtons.Left Then    '只有左击事件会触发
             ' Depends on the second press of the double-click having set IsSelect again before
             ' this event fires.
@@ -1599,7 +1599,7 @@ Imports System.ComponentModel.Design
 #End Region
 
 #Region "失去焦点"
-    Private Sub BaseControl_LostFocus(sender As Object, e As EventArgs) Handles Me.LostFocus
+    Private Sub SFC_Base_LostFocus(sender As Object, e As EventArgs) Handles Me.LostFocus
         IsSelect = False
         IsInSelect = False
         IsOutSelect = False
@@ -1608,7 +1608,7 @@ Imports System.ComponentModel.Design
 
 
 #Region "鼠标离开"
-    Private Sub BaseControl_MouseLeave(sender As Object, e As EventArgs) Handles Me.MouseLeave
+    Private Sub SFC_Base_MouseLeave(sender As Object, e As EventArgs) Handles Me.MouseLeave
         IsSelect = False
         IsInSelect = False
         IsOutSelect = False
@@ -1620,7 +1620,7 @@ Imports System.ComponentModel.Design
     ''' Reapplies the fixed sizes from New. Both sets of numbers have to stay equal, and the region
     ''' properties assume these heights.
     ''' </summary>
-    Private Sub BaseControl_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
+    Private Sub SFC_Base_SizeChanged(sender As Object, e As EventArgs) Handles Me.SizeChanged
         '设置大小
         Select Case Type
             Case ControlType.Init
@@ -1647,7 +1647,7 @@ Imports System.ComponentModel.Design
 
 #Region "获取所属面板控件"
 
-    Private Sub BaseControl_ParentChanged(sender As Object, e As EventArgs) Handles Me.ParentChanged
+    Private Sub SFC_Base_ParentChanged(sender As Object, e As EventArgs) Handles Me.ParentChanged
         ' Panl is kept only for an SFC_Panle parent. Otherwise it is Nothing, and the Panl?. calls
         ' in AddControl do nothing.
         If TypeOf Parent Is SFC_Panle Then

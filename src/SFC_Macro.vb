@@ -78,7 +78,7 @@ Imports System.ComponentModel
         End Set
     End Property
     Private MyMacroPanl As SFC_UserControl
-    Private Sub SFC_ActionTransm_Action(ByVal sender As Object) Handles MyBase.Active
+    Private Sub SFC_Macro_Action(ByVal sender As Object) Handles MyBase.Active
         Me.State = StateType.Active
 
         ' Without a nested panel, the macro completes within the same call.
@@ -132,7 +132,7 @@ Imports System.ComponentModel
     ''' Same forced-stop hand-off as the start step: the last output slot is the target and must
     ''' exist.
     ''' </summary>
-    Private Sub SFC_ActionTransm_StopEx(ByVal sender As Object) Handles MyBase.StopEx
+    Private Sub SFC_Macro_StopEx(ByVal sender As Object) Handles MyBase.StopEx
         If Me.MyOutAnchor(Me.MyOutAnchor.Length - 1) IsNot Nothing Then
             Me.State = StateType.Complete
 
@@ -169,7 +169,7 @@ Imports System.ComponentModel
         End If
     End Sub
 
-    Private Sub SFC_ActionTransm_TransmDownComplete(ByVal sender As Object) Handles Me.TransmDownComplete
+    Private Sub SFC_Macro_TransmDownComplete(ByVal sender As Object) Handles Me.TransmDownComplete
         Dim MyTmp As SFC_TransmAction
         Dim MyTmp1 As SFC_TransmActTran
         Dim MyTmp2 As SFC_Base

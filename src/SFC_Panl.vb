@@ -184,13 +184,13 @@ Public Class SFC_Panl
     ''' <summary>
     ''' At runtime the check runs in Init instead.
     ''' </summary>
-    Private Sub SFC_Control_CheckEvent(sender As Object) Handles Me.CheckEvent
+    Private Sub SFC_Panl_CheckEvent(sender As Object) Handles Me.CheckEvent
         If Me.DesignMode Then
             Check()
         End If
     End Sub
 
-    Private Sub SFC_Control_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
+    Private Sub SFC_Panl_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         Dim TextSize As SizeF
         ' After Init, ControlObj holds the sorted steps and is used. Before that, every
         ' BaseControl child is drawn in Controls order.
@@ -625,7 +625,7 @@ Public Class SFC_Panl
 
 
 
-    Private Sub SFC_Control_ControlAdded(sender As Object, e As ControlEventArgs) Handles Me.ControlAdded
+    Private Sub SFC_Panl_ControlAdded(sender As Object, e As ControlEventArgs) Handles Me.ControlAdded
         ' SFC_UserControl children are ignored by tracking and checking.
         If TypeOf e.Control Is SFC_UserControl Then
             Exit Sub
@@ -636,7 +636,7 @@ Public Class SFC_Panl
         End If
         OnCheckEvent()
     End Sub
-    Private Sub SFC_Control_ControlRemoved(sender As Object, e As ControlEventArgs) Handles Me.ControlRemoved
+    Private Sub SFC_Panl_ControlRemoved(sender As Object, e As ControlEventArgs) Handles Me.ControlRemoved
         If TypeOf e.Control Is SFC_UserControl Then
             Exit Sub
         End If

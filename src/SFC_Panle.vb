@@ -56,7 +56,7 @@ Imports SFC_Control.Dog
     ''' <summary>
     ''' The check runs here only at design time. At run time Check is called by Init.
     ''' </summary>
-    Private Sub SFC_Control_CheckEvent(sender As Object) Handles Me.CheckEvent
+    Private Sub SFC_Panle_CheckEvent(sender As Object) Handles Me.CheckEvent
         If Me.DesignMode Then
             Call Check()
         End If
@@ -74,7 +74,7 @@ Imports SFC_Control.Dog
         End Set
     End Property
     '绘制控件
-    Private Sub SFC_Control_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
+    Private Sub SFC_Panle_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
         Dim i As Integer
         ' ControlObj is filled only by Init. Before that, such as in the designer, the steps are
         ' taken from Controls.
@@ -509,7 +509,7 @@ Imports SFC_Control.Dog
         End Try
     End Sub
     '控件添加事件
-    Private Sub SFC_Control_ControlAdded(sender As Object, e As ControlEventArgs) Handles Me.ControlAdded
+    Private Sub SFC_Panle_ControlAdded(sender As Object, e As ControlEventArgs) Handles Me.ControlAdded
         If TypeOf (e.Control) Is SFC_UserControl Then Exit Sub  '忽略SFC窗体编辑的控件
         ' InitControl keeps the initial steps in the order they were added. Check treats the first
         ' one as valid.
@@ -520,7 +520,7 @@ Imports SFC_Control.Dog
         OnCheckEvent()
     End Sub
     '控件移除事件
-    Private Sub SFC_Control_ControlRemoved(sender As Object, e As ControlEventArgs) Handles Me.ControlRemoved
+    Private Sub SFC_Panle_ControlRemoved(sender As Object, e As ControlEventArgs) Handles Me.ControlRemoved
         If TypeOf (e.Control) Is SFC_UserControl Then Exit Sub  '忽略SFC窗体编辑的控件
         If TypeOf (e.Control) Is SFC_Base Then
             If TypeOf (e.Control) Is SFC_Init Then  '控件是初始控件

@@ -95,7 +95,7 @@ Public Class SFC_TransmActTran
     ''' Acts only when the last output slot holds a target. That slot is the stop target, which the
     ''' normal downward pass never uses.
     ''' </summary>
-    Private Sub SFC_TransmAction_StopExActive(sender As Object) Handles Me.StopEx
+    Private Sub SFC_TransmActTran_StopEx(sender As Object) Handles Me.StopEx
         If MyOutAnchor(MyOutAnchor.Length - 1) IsNot Nothing Then
             State = StateType.Complete
             For InAnchorNum As Integer = 0 To InAnchor.Count - 1

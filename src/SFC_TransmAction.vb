@@ -46,7 +46,7 @@ Public Class SFC_TransmAction
         End Get
     End Property
 
-    Private Sub SFC_ActionTransm_Action(ByVal sender As Object) Handles MyBase.Active '动作
+    Private Sub SFC_TransmAction_Action(ByVal sender As Object) Handles MyBase.Active '动作
 
         ' When merging, every preceding step must be Complete before this step moves on. Otherwise
         ' it returns with its state unchanged. An empty InAnchor list lets it through.
@@ -73,7 +73,7 @@ Public Class SFC_TransmAction
 
     End Sub
 
-    Private Sub SFC_TransmAction_StopExActive(sender As Object) Handles MyBase.StopEx
+    Private Sub SFC_TransmAction_StopEx(sender As Object) Handles MyBase.StopEx
         If MyOutAnchor(MyOutAnchor.Length - 1) Is Nothing Then Exit Sub
 
         State = StateType.Complete

@@ -23,7 +23,7 @@ Public Class DemoTests
             Dim t As New Timers.Timer(20), ticks = 0
             AddHandler t.Elapsed, Sub() ticks += 1
             GetType(DemoForm).GetField("t", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(f, t)
-            Raise(f, "SFC_Form_FormClosed", f, New FormClosedEventArgs(CloseReason.UserClosing))
+            Raise(f, "DemoForm_FormClosed", f, New FormClosedEventArgs(CloseReason.UserClosing))
             Try
                 f.Time()
             Catch ex As ObjectDisposedException
