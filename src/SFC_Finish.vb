@@ -13,6 +13,6 @@ Public Class SFC_Finish
     Private Sub SFC_Finish_Action(sender As Object) Handles Me.Active
         If Panl Is Nothing Then Exit Sub
         Panl.Stop()
-        Panl.OnStopEvente()
+        Panl.OnStopEvent()
     End Sub
 End Class

@@ -177,7 +177,7 @@ Public Class SFC_Panl
     <ComponentModel.Description("停止事件")>
     <ComponentModel.Category("流程控制")>
     Public Event StopEvent(sender As Object)
-    Friend Sub OnStopEvente()
+    Friend Sub OnStopEvent()
         RaiseEvent StopEvent(Me)
     End Sub
 

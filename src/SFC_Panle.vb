@@ -294,7 +294,7 @@ Imports SFC_Control.Dog
                             End If
                             ' Links that are further back get no line. They get a short arrow stub
                             ' plus a label at each end.
-                            Dim ArrowAngel As Integer = 20
+                            Dim ArrowAngle As Integer = 20
                             P.Width = 1
                             ' Anchor index 10 is drawn translucent.
                             If n = 10 Then
@@ -318,11 +318,11 @@ Imports SFC_Control.Dog
                                 Graphics.DrawLine(P, New PointF(c.OutAnchorPos.X - 4, c.OutAnchorPos.Y), StartPoint)
                                 PointList.Clear()
                                 PointList.Add(StartPoint)
-                                MovePoint.X = 12 * Math.Cos(ArrowAngel / 180 * Math.PI) + StartPoint.X
-                                MovePoint.Y = 12 * Math.Sin(ArrowAngel / 180 * Math.PI) + StartPoint.Y
+                                MovePoint.X = 12 * Math.Cos(ArrowAngle / 180 * Math.PI) + StartPoint.X
+                                MovePoint.Y = 12 * Math.Sin(ArrowAngle / 180 * Math.PI) + StartPoint.Y
                                 PointList.Add(MovePoint)
-                                ResPoint.X = 12 * Math.Cos(-ArrowAngel / 180 * Math.PI) + StartPoint.X
-                                ResPoint.Y = 12 * Math.Sin(-ArrowAngel / 180 * Math.PI) + StartPoint.Y
+                                ResPoint.X = 12 * Math.Cos(-ArrowAngle / 180 * Math.PI) + StartPoint.X
+                                ResPoint.Y = 12 * Math.Sin(-ArrowAngle / 180 * Math.PI) + StartPoint.Y
                                 PointList.Add(ResPoint)
                                 Using SB As New SolidBrush(P.Color)
                                     Graphics.FillPolygon(SB, PointList.ToArray)
@@ -337,11 +337,11 @@ Imports SFC_Control.Dog
                                 Graphics.DrawLine(P, New PointF(c.OutAnchorPos.X + 4, c.OutAnchorPos.Y), StartPoint)
                                 PointList.Clear()
                                 PointList.Add(StartPoint)
-                                MovePoint.X = 12 * Math.Cos((180 + ArrowAngel) / 180 * Math.PI) + StartPoint.X
-                                MovePoint.Y = 12 * Math.Sin((180 + ArrowAngel) / 180 * Math.PI) + StartPoint.Y
+                                MovePoint.X = 12 * Math.Cos((180 + ArrowAngle) / 180 * Math.PI) + StartPoint.X
+                                MovePoint.Y = 12 * Math.Sin((180 + ArrowAngle) / 180 * Math.PI) + StartPoint.Y
                                 PointList.Add(MovePoint)
-                                ResPoint.X = 12 * Math.Cos((180 - ArrowAngel) / 180 * Math.PI) + StartPoint.X
-                                ResPoint.Y = 12 * Math.Sin((180 - ArrowAngel) / 180 * Math.PI) + StartPoint.Y
+                                ResPoint.X = 12 * Math.Cos((180 - ArrowAngle) / 180 * Math.PI) + StartPoint.X
+                                ResPoint.Y = 12 * Math.Sin((180 - ArrowAngle) / 180 * Math.PI) + StartPoint.Y
                                 PointList.Add(ResPoint)
                                 Using SB As New SolidBrush(P.Color)
                                     Graphics.FillPolygon(SB, PointList.ToArray)
@@ -361,7 +361,7 @@ Imports SFC_Control.Dog
     Private Shared Sub InAnchorTextPaint(Graphics As Graphics, c As SFC_Base)
         Dim StringFormat As New StringFormat(StringFormatFlags.NoClip)
         Dim PointList As New List(Of PointF)    '路径点集合
-        Dim ArrowAngel As Integer = 20
+        Dim ArrowAngle As Integer = 20
         Try
             If c.InAnchorText.Count > 0 Then
                 Dim StartPoint As PointF     '起始点
@@ -382,11 +382,11 @@ Imports SFC_Control.Dog
                         Graphics.DrawLine(P, New PointF(c.InAnchorPos.X - 20, c.InAnchorPos.Y), StartPoint)
                         PointList.Clear()
                         PointList.Add(StartPoint)
-                        MovePoint.X = 12 * Math.Cos((180 + ArrowAngel) / 180 * Math.PI) + StartPoint.X
-                        MovePoint.Y = 12 * Math.Sin((180 + ArrowAngel) / 180 * Math.PI) + StartPoint.Y
+                        MovePoint.X = 12 * Math.Cos((180 + ArrowAngle) / 180 * Math.PI) + StartPoint.X
+                        MovePoint.Y = 12 * Math.Sin((180 + ArrowAngle) / 180 * Math.PI) + StartPoint.Y
                         PointList.Add(MovePoint)
-                        ResPoint.X = 12 * Math.Cos((180 - ArrowAngel) / 180 * Math.PI) + StartPoint.X
-                        ResPoint.Y = 12 * Math.Sin((180 - ArrowAngel) / 180 * Math.PI) + StartPoint.Y
+                        ResPoint.X = 12 * Math.Cos((180 - ArrowAngle) / 180 * Math.PI) + StartPoint.X
+                        ResPoint.Y = 12 * Math.Sin((180 - ArrowAngle) / 180 * Math.PI) + StartPoint.Y
                         PointList.Add(ResPoint)
                         Using SB As New SolidBrush(P.Color)
                             Graphics.FillPolygon(SB, PointList.ToArray)
@@ -396,11 +396,11 @@ Imports SFC_Control.Dog
                         Graphics.DrawLine(P, New PointF(c.InAnchorPos.X + 20, c.InAnchorPos.Y), StartPoint)
                         PointList.Clear()
                         PointList.Add(StartPoint)
-                        MovePoint.X = 12 * Math.Cos((ArrowAngel) / 180 * Math.PI) + StartPoint.X
-                        MovePoint.Y = 12 * Math.Sin((ArrowAngel) / 180 * Math.PI) + StartPoint.Y
+                        MovePoint.X = 12 * Math.Cos((ArrowAngle) / 180 * Math.PI) + StartPoint.X
+                        MovePoint.Y = 12 * Math.Sin((ArrowAngle) / 180 * Math.PI) + StartPoint.Y
                         PointList.Add(MovePoint)
-                        ResPoint.X = 12 * Math.Cos((-ArrowAngel) / 180 * Math.PI) + StartPoint.X
-                        ResPoint.Y = 12 * Math.Sin((-ArrowAngel) / 180 * Math.PI) + StartPoint.Y
+                        ResPoint.X = 12 * Math.Cos((-ArrowAngle) / 180 * Math.PI) + StartPoint.X
+                        ResPoint.Y = 12 * Math.Sin((-ArrowAngle) / 180 * Math.PI) + StartPoint.Y
                         PointList.Add(ResPoint)
                         Using SB As New SolidBrush(P.Color)
                             Graphics.FillPolygon(SB, PointList.ToArray)
@@ -713,7 +713,7 @@ Imports SFC_Control.Dog
     End Sub
 
     <Browsable(True), Description("停止事件"), Category("流程控制")> Public Event StopEvent(sender As Object)      '停止事件
-    Friend Sub OnStopEvente()
+    Friend Sub OnStopEvent()
         RaiseEvent StopEvent(Me)
     End Sub
     Private Function SetInit() As Boolean

@@ -24,6 +24,6 @@ Public Class SFC_ProFinish
         Next
         If Panl Is Nothing Then Exit Sub
         Panl.State = SFC_Panle.RunStateType.ProStop
-        Panl.OnStopEvente()
+        Panl.OnStopEvent()
     End Sub
 End Class
