@@ -100,46 +100,46 @@ Public Event StopExActive(ByVal sender As Object)
         If Me.MyOutAnchor(Me.MyOutAnchor.Length - 1) IsNot Nothing Then
             Me.State = StateType.Complete
 
-            Dim MyTmp As SFC_TransmAction
-            Dim MyTmp1 As SFC_TransmActTran
-            Dim MyTmp2 As SFC_Base
+            Dim TransmActionTarget As SFC_TransmAction
+            Dim TransmActTranTarget As SFC_TransmActTran
+            Dim Target As SFC_Base
 
             ' Only the first matching Case runs, so the SFC_Base case takes whatever the two cases
             ' above do not match.
             Select Case True
                 Case TypeOf Me.MyOutAnchor(Me.MyOutAnchor.Length - 1) Is SFC_TransmAction
-                    MyTmp = Me.MyOutAnchor(Me.MyOutAnchor.Length - 1)
+                    TransmActionTarget = Me.MyOutAnchor(Me.MyOutAnchor.Length - 1)
                     Me.OutState(Me.MyOutAnchor.Length - 1) = StateType.Complete
                     ' A target numbered below this step is activated at once through OnActive.
                     ' Otherwise only its State is set to Active and nothing of it runs here.
-                    If Me.Num > MyTmp.Num Then
-                        MyTmp.OnActive()
+                    If Me.Num > TransmActionTarget.Num Then
+                        TransmActionTarget.OnActive()
                     Else
-                        MyTmp.State = StateType.Active
+                        TransmActionTarget.State = StateType.Active
                     End If
                 Case TypeOf Me.MyOutAnchor(Me.MyOutAnchor.Length - 1) Is SFC_TransmActTran
-                    MyTmp1 = Me.MyOutAnchor(Me.MyOutAnchor.Length - 1)
+                    TransmActTranTarget = Me.MyOutAnchor(Me.MyOutAnchor.Length - 1)
                     Me.OutState(Me.MyOutAnchor.Length - 1) = StateType.Complete
-                    If Me.Num > MyTmp1.Num Then
-                        MyTmp1.OnActive()
+                    If Me.Num > TransmActTranTarget.Num Then
+                        TransmActTranTarget.OnActive()
                     Else
-                        MyTmp1.State = StateType.Active
+                        TransmActTranTarget.State = StateType.Active
                     End If
                 Case TypeOf Me.MyOutAnchor(Me.MyOutAnchor.Length - 1) Is SFC_Base
-                    MyTmp2 = Me.MyOutAnchor(Me.MyOutAnchor.Length - 1)
+                    Target = Me.MyOutAnchor(Me.MyOutAnchor.Length - 1)
                     Me.OutState(Me.MyOutAnchor.Length - 1) = StateType.Complete
-                    If Me.Num > MyTmp2.Num Then
-                        MyTmp2.OnActive()
+                    If Me.Num > Target.Num Then
+                        Target.OnActive()
                     Else
-                        MyTmp2.State = StateType.Active
+                        Target.State = StateType.Active
                     End If
             End Select
         End If
     End Sub
     Private Sub SFC_Init_Action(ByVal sender As Object) Handles MyBase.Active
-        Dim MyTmp As SFC_TransmAction
-        Dim MyTmp1 As SFC_TransmActTran
-        Dim MyTmp2 As SFC_Base
+        Dim TransmActionTarget As SFC_TransmAction
+        Dim TransmActTranTarget As SFC_TransmActTran
+        Dim Target As SFC_Base
         ' This is set before any successor runs, so a successor that reads this step while being
         ' activated already sees it complete.
         Me.State = StateType.Complete
@@ -149,34 +149,34 @@ Public Event StopExActive(ByVal sender As Object)
         For i As Integer = 0 To Me.MyOutAnchor.Length - 2
             Select Case True
                 Case TypeOf Me.MyOutAnchor(i) Is SFC_TransmAction
-                    MyTmp = Me.MyOutAnchor(i)
+                    TransmActionTarget = Me.MyOutAnchor(i)
                     Me.OutState(i) = StateType.Complete
-                    If Me.Num > MyTmp.Num Then
-                        MyTmp.OnActive()
+                    If Me.Num > TransmActionTarget.Num Then
+                        TransmActionTarget.OnActive()
                         ' If an activated action completes within the same call, the remaining
                         ' outputs are not visited and keep their state. For example, if slot 0
                         ' completes, slots 1 and 2 are left untouched.
-                        If MyTmp.State = StateType.Complete Then Exit For
+                        If TransmActionTarget.State = StateType.Complete Then Exit For
                     Else
-                        MyTmp.State = StateType.Active
+                        TransmActionTarget.State = StateType.Active
                     End If
                 Case TypeOf Me.MyOutAnchor(i) Is SFC_TransmActTran
-                    MyTmp1 = Me.MyOutAnchor(i)
+                    TransmActTranTarget = Me.MyOutAnchor(i)
                     Me.OutState(i) = StateType.Complete
-                    If Me.Num > MyTmp1.Num Then
-                        MyTmp1.OnActive()
+                    If Me.Num > TransmActTranTarget.Num Then
+                        TransmActTranTarget.OnActive()
                         ' A transition-action that reaches TransmUp likewise ends the pass.
-                        If MyTmp1.State = StateType.TransmUp Then Exit For
+                        If TransmActTranTarget.State = StateType.TransmUp Then Exit For
                     Else
-                        MyTmp1.State = StateType.Active
+                        TransmActTranTarget.State = StateType.Active
                     End If
                 Case TypeOf Me.MyOutAnchor(i) Is SFC_Base
-                    MyTmp2 = Me.MyOutAnchor(i)
+                    Target = Me.MyOutAnchor(i)
                     Me.OutState(i) = StateType.Complete
-                    If Me.Num > MyTmp2.Num Then
-                        MyTmp2.OnActive()
+                    If Me.Num > Target.Num Then
+                        Target.OnActive()
                     Else
-                        MyTmp2.State = StateType.Active
+                        Target.State = StateType.Active
                     End If
             End Select
 

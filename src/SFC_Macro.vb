@@ -136,43 +136,43 @@ Imports System.ComponentModel
         If Me.MyOutAnchor(Me.MyOutAnchor.Length - 1) IsNot Nothing Then
             Me.State = StateType.Complete
 
-            Dim MyTmp As SFC_TransmAction
-            Dim MyTmp1 As SFC_TransmActTran
-            Dim MyTmp2 As SFC_Base
+            Dim TransmActionTarget As SFC_TransmAction
+            Dim TransmActTranTarget As SFC_TransmActTran
+            Dim Target As SFC_Base
 
             Select Case True
                 Case TypeOf Me.MyOutAnchor(Me.MyOutAnchor.Length - 1) Is SFC_TransmAction
-                    MyTmp = Me.MyOutAnchor(Me.MyOutAnchor.Length - 1)
+                    TransmActionTarget = Me.MyOutAnchor(Me.MyOutAnchor.Length - 1)
                     Me.OutState(Me.MyOutAnchor.Length - 1) = StateType.Complete
-                    If Me.Num > MyTmp.Num Then
-                        MyTmp.OnActive()
+                    If Me.Num > TransmActionTarget.Num Then
+                        TransmActionTarget.OnActive()
                     Else
-                        MyTmp.State = StateType.Active
+                        TransmActionTarget.State = StateType.Active
                     End If
                 Case TypeOf Me.MyOutAnchor(Me.MyOutAnchor.Length - 1) Is SFC_TransmActTran
-                    MyTmp1 = Me.MyOutAnchor(Me.MyOutAnchor.Length - 1)
+                    TransmActTranTarget = Me.MyOutAnchor(Me.MyOutAnchor.Length - 1)
                     Me.OutState(Me.MyOutAnchor.Length - 1) = StateType.Complete
-                    If Me.Num > MyTmp1.Num Then
-                        MyTmp1.OnActive()
+                    If Me.Num > TransmActTranTarget.Num Then
+                        TransmActTranTarget.OnActive()
                     Else
-                        MyTmp1.State = StateType.Active
+                        TransmActTranTarget.State = StateType.Active
                     End If
                 Case TypeOf Me.MyOutAnchor(Me.MyOutAnchor.Length - 1) Is SFC_Base
-                    MyTmp2 = Me.MyOutAnchor(Me.MyOutAnchor.Length - 1)
+                    Target = Me.MyOutAnchor(Me.MyOutAnchor.Length - 1)
                     Me.OutState(Me.MyOutAnchor.Length - 1) = StateType.Complete
-                    If Me.Num > MyTmp2.Num Then
-                        MyTmp2.OnActive()
+                    If Me.Num > Target.Num Then
+                        Target.OnActive()
                     Else
-                        MyTmp2.State = StateType.Active
+                        Target.State = StateType.Active
                     End If
             End Select
         End If
     End Sub
 
     Private Sub SFC_Macro_TransmDownComplete(ByVal sender As Object) Handles Me.TransmDownComplete
-        Dim MyTmp As SFC_TransmAction
-        Dim MyTmp1 As SFC_TransmActTran
-        Dim MyTmp2 As SFC_Base
+        Dim TransmActionTarget As SFC_TransmAction
+        Dim TransmActTranTarget As SFC_TransmActTran
+        Dim Target As SFC_Base
         ' This is set before predecessors are reset and successors activated, so any of them that
         ' reads this step sees it complete.
         Me.State = StateType.Complete
@@ -196,30 +196,30 @@ Imports System.ComponentModel
             ' activated action completes or a transition-action reaches TransmUp.
             Select Case True
                 Case TypeOf Me.MyOutAnchor(i) Is SFC_TransmAction
-                    MyTmp = Me.MyOutAnchor(i)
+                    TransmActionTarget = Me.MyOutAnchor(i)
                     Me.OutState(i) = StateType.Complete
-                    If Me.Num > MyTmp.Num Then
-                        MyTmp.OnActive()
-                        If MyTmp.State = StateType.Complete Then Exit For
+                    If Me.Num > TransmActionTarget.Num Then
+                        TransmActionTarget.OnActive()
+                        If TransmActionTarget.State = StateType.Complete Then Exit For
                     Else
-                        MyTmp.State = StateType.Active
+                        TransmActionTarget.State = StateType.Active
                     End If
                 Case TypeOf Me.MyOutAnchor(i) Is SFC_TransmActTran
-                    MyTmp1 = Me.MyOutAnchor(i)
+                    TransmActTranTarget = Me.MyOutAnchor(i)
                     Me.OutState(i) = StateType.Complete
-                    If Me.Num > MyTmp1.Num Then
-                        MyTmp1.OnActive()
-                        If MyTmp1.State = StateType.TransmUp Then Exit For
+                    If Me.Num > TransmActTranTarget.Num Then
+                        TransmActTranTarget.OnActive()
+                        If TransmActTranTarget.State = StateType.TransmUp Then Exit For
                     Else
-                        MyTmp1.State = StateType.Active
+                        TransmActTranTarget.State = StateType.Active
                     End If
                 Case TypeOf Me.MyOutAnchor(i) Is SFC_Base
-                    MyTmp2 = Me.MyOutAnchor(i)
+                    Target = Me.MyOutAnchor(i)
                     Me.OutState(i) = StateType.Complete
-                    If Me.Num > MyTmp2.Num Then
-                        MyTmp2.OnActive()
+                    If Me.Num > Target.Num Then
+                        Target.OnActive()
                     Else
-                        MyTmp2.State = StateType.Active
+                        Target.State = StateType.Active
                     End If
             End Select
         Next

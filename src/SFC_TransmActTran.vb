@@ -119,38 +119,38 @@ Public Class SFC_TransmActTran
             ' untouched.
             Select Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_TransmAction
                 Case True
-                    Dim tmp As SFC_TransmAction = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_TransmAction)
+                    Dim Target As SFC_TransmAction = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_TransmAction)
                     OutState(MyOutAnchor.Length - 1) = StateType.Complete
                     ' A target numbered below this node is fired at once. For example, with Num 5
-                    ' and tmp.Num 3, OnActive runs now. With tmp.Num 7 the target is only marked
+                    ' and Target.Num 3, OnActive runs now. With Target.Num 7 the target is only marked
                     ' Active.
-                    Select Case Num > tmp.Num
+                    Select Case Num > Target.Num
                         Case True
-                            tmp.OnActive()
+                            Target.OnActive()
                         Case False
-                            tmp.State = StateType.Active
+                            Target.State = StateType.Active
                     End Select
                 Case False
                     Select Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_TransmActTran
                         Case True
-                            Dim tmp As SFC_TransmActTran = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_TransmActTran)
+                            Dim Target As SFC_TransmActTran = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_TransmActTran)
                             OutState(MyOutAnchor.Length - 1) = StateType.Complete
-                            Select Case Num > tmp.Num
+                            Select Case Num > Target.Num
                                 Case True
-                                    tmp.OnActive()
+                                    Target.OnActive()
                                 Case False
-                                    tmp.State = StateType.Active
+                                    Target.State = StateType.Active
                             End Select
                         Case False
                             Select Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_Base
                                 Case True
-                                    Dim tmp As SFC_Base = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_Base)
+                                    Dim Target As SFC_Base = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_Base)
                                     OutState(MyOutAnchor.Length - 1) = StateType.Complete
-                                    Select Case Num > tmp.Num
+                                    Select Case Num > Target.Num
                                         Case True
-                                            tmp.OnActive()
+                                            Target.OnActive()
                                         Case False
-                                            tmp.State = StateType.Active
+                                            Target.State = StateType.Active
                                     End Select
                             End Select
                     End Select
@@ -204,49 +204,49 @@ Public Class SFC_TransmActTran
         For OutAnchorNum As Integer = 0 To Me.MyOutAnchor.Length - 2
             Select Case TypeOf MyOutAnchor(OutAnchorNum) Is SFC_TransmAction
                 Case True
-                    Dim tmp As SFC_TransmAction = CType(MyOutAnchor(OutAnchorNum), SFC_TransmAction)
+                    Dim Target As SFC_TransmAction = CType(MyOutAnchor(OutAnchorNum), SFC_TransmAction)
                     OutState(OutAnchorNum) = StateType.Complete
-                    Select Case Num > tmp.Num
+                    Select Case Num > Target.Num
                         Case True
-                            tmp.OnActive()
+                            Target.OnActive()
                             ' If the fired action finished at once, the remaining output slots are
                             ' not visited.
-                            Select Case tmp.State = StateType.Complete
+                            Select Case Target.State = StateType.Complete
                                 Case True
                                     Exit Sub
                             End Select
                         Case False
-                            tmp.State = StateType.Active
+                            Target.State = StateType.Active
                     End Select
                 Case False
                     Select Case TypeOf MyOutAnchor(OutAnchorNum) Is SFC_TransmActTran
                         Case True
-                            Dim tmp As SFC_TransmActTran = CType(MyOutAnchor(OutAnchorNum), SFC_TransmActTran)
+                            Dim Target As SFC_TransmActTran = CType(MyOutAnchor(OutAnchorNum), SFC_TransmActTran)
                             OutState(OutAnchorNum) = StateType.Complete
-                            Select Case Num > tmp.Num
+                            Select Case Num > Target.Num
                                 Case True
-                                    tmp.OnActive()
+                                    Target.OnActive()
                                     ' If the fired node entered its upward pass, the remaining
                                     ' output slots are not visited.
-                                    Select Case tmp.State = StateType.TransmUp
+                                    Select Case Target.State = StateType.TransmUp
                                         Case True
                                             Exit Sub
                                     End Select
                                 Case False
-                                    tmp.State = StateType.Active
+                                    Target.State = StateType.Active
                             End Select
                         Case False
                             Select Case TypeOf MyOutAnchor(OutAnchorNum) Is SFC_Base
                                 Case True
-                                    Dim tmp As SFC_Base = CType(MyOutAnchor(OutAnchorNum), SFC_Base)
+                                    Dim Target As SFC_Base = CType(MyOutAnchor(OutAnchorNum), SFC_Base)
                                     OutState(OutAnchorNum) = StateType.Complete
                                     ' As above, only a lower-numbered target is fired immediately;
                                     ' a higher-numbered one is only marked Active.
-                                    Select Case Num > tmp.Num
+                                    Select Case Num > Target.Num
                                         Case True
-                                            tmp.OnActive()
+                                            Target.OnActive()
                                         Case False
-                                            tmp.State = StateType.Active
+                                            Target.State = StateType.Active
                                     End Select
                             End Select
                     End Select

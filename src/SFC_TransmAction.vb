@@ -98,30 +98,30 @@ Public Class SFC_TransmAction
         ' On stop, only the last out-anchor is started; the other branches are left as they are.
         Select Case True
             Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_TransmAction
-                Dim bss As SFC_TransmAction = MyOutAnchor(MyOutAnchor.Length - 1)
+                Dim Target As SFC_TransmAction = MyOutAnchor(MyOutAnchor.Length - 1)
                 OutState(MyOutAnchor.Length - 1) = StateType.Complete
                 ' A higher Num starts the next step at once. For example, Num 5 followed by Num 3
                 ' calls OnActive. Num 5 followed by Num 7 only marks it Active.
-                If Num > bss.Num Then
-                    bss.OnActive()
+                If Num > Target.Num Then
+                    Target.OnActive()
                 Else
-                    bss.State = StateType.Active
+                    Target.State = StateType.Active
                 End If
             Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_TransmActTran
-                Dim bss As SFC_TransmActTran = MyOutAnchor(MyOutAnchor.Length - 1)
+                Dim Target As SFC_TransmActTran = MyOutAnchor(MyOutAnchor.Length - 1)
                 OutState(MyOutAnchor.Length - 1) = StateType.Complete
-                If Num > bss.Num Then
-                    bss.OnActive()
+                If Num > Target.Num Then
+                    Target.OnActive()
                 Else
-                    bss.State = StateType.Active
+                    Target.State = StateType.Active
                 End If
             Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_Base
-                Dim bss As SFC_Base = MyOutAnchor(MyOutAnchor.Length - 1)
+                Dim Target As SFC_Base = MyOutAnchor(MyOutAnchor.Length - 1)
                 OutState(MyOutAnchor.Length - 1) = StateType.Complete
-                If Num > bss.Num Then
-                    bss.OnActive()
+                If Num > Target.Num Then
+                    Target.OnActive()
                 Else
-                    bss.State = StateType.Active
+                    Target.State = StateType.Active
                 End If
             Case Else
         End Select
@@ -156,41 +156,41 @@ Public Class SFC_TransmAction
         For index As Integer = 0 To MyOutAnchor.Length - 2
             Select Case True
                 Case TypeOf MyOutAnchor(index) Is SFC_TransmAction
-                    Dim bss As SFC_TransmAction = MyOutAnchor(index)
+                    Dim Target As SFC_TransmAction = MyOutAnchor(index)
                     OutState(index) = StateType.Complete
-                    If Num > bss.Num Then
-                        bss.OnActive()
+                    If Num > Target.Num Then
+                        Target.OnActive()
                         ' If the started step completes at once, the loop stops and later branches
                         ' are not started.
-                        If bss.State <> StateType.Complete Then
+                        If Target.State <> StateType.Complete Then
                             '如果生成主动动作，但是动作未结束，继续循环。
                             Continue For
                         End If
                         Exit For
                     Else
-                        bss.State = StateType.Active
+                        Target.State = StateType.Active
                     End If
                 Case TypeOf MyOutAnchor(index) Is SFC_TransmActTran
-                    Dim bss As SFC_TransmActTran = MyOutAnchor(index)
+                    Dim Target As SFC_TransmActTran = MyOutAnchor(index)
                     OutState(index) = StateType.Complete
-                    If Num > bss.Num Then
-                        bss.OnActive()
-                        If bss.State <> StateType.TransmUp Then
+                    If Num > Target.Num Then
+                        Target.OnActive()
+                        If Target.State <> StateType.TransmUp Then
                             '如果生成主动动作，但是动作未结束，继续循环。
                             Continue For
                         End If
                         Exit For
                     Else
-                        bss.State = StateType.Active
+                        Target.State = StateType.Active
                     End If
                 Case TypeOf MyOutAnchor(index) Is SFC_Base
-                    Dim bss As SFC_Base = MyOutAnchor(index)
+                    Dim Target As SFC_Base = MyOutAnchor(index)
                     OutState(index) = StateType.Complete
                     ' Other step types never end the loop early.
-                    If Num > bss.Num Then
-                        bss.OnActive()
+                    If Num > Target.Num Then
+                        Target.OnActive()
                     Else
-                        bss.State = StateType.Active
+                        Target.State = StateType.Active
                     End If
                 Case Else
             End Select
