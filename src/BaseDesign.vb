@@ -61,8 +61,7 @@ Public Class BaseGlyph
     Public Overrides ReadOnly Property Bounds As Rectangle
         Get
             Dim p = behaviorSvc.ControlToAdornerWindow(control)
-            Dim rect As New Rectangle(p.X + control.MainRegion.X + control.MainRegion.Width - 8, p.Y + control.MainRegion.Y, 8, 8)
-            Return rect
+            Return New Rectangle(p.X + control.MainRegion.X + control.MainRegion.Width - 8, p.Y + control.MainRegion.Y, 8, 8)
         End Get
     End Property
     ''' <summary>
@@ -231,9 +230,6 @@ Public Class BaseGlyph
         End Sub
 
         Public Overrides Function OnMouseDown(g As Glyph, button As MouseButtons, mouseLoc As Point) As Boolean
-            ' This flag is never reassigned, so the test below is True exactly when IsSelect
-            ' is True.
-            Dim bContinueDragging As Boolean = True
             Try
                 ' mouseLoc is stored as received, in adorner-window coordinates.
                 control.MouseLoc = mouseLoc
@@ -264,7 +260,7 @@ Public Class BaseGlyph
                     Case MouseButtons.Left
                         ' A left press on the corner square opens the property dialog modally.
                         ' Right presses never open it.
-                        If (bContinueDragging = control.IsSelect) Then
+                        If control.IsSelect Then
                             f.ShowDialog()
                         End If
                 End Select
@@ -307,57 +303,57 @@ Public Class BaseGlyph
                                                 ' descriptor instead of a plain assignment. That way
                                                 ' the change goes through TypeDescriptor, where the
                                                 ' designer can observe component property changes.
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor")
                                                 ' Exit Select leaves only the inner Select. When the
                                                 ' property is not found, the descriptor write is
                                                 ' skipped and the slot stays cleared.
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor, Object))
+                                                propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor)
                                             Case 1
                                                 parent.OutControl.OutAnchor1 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor1")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor1")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor1, Object))
+                                                propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor1)
                                             Case 2
                                                 parent.OutControl.OutAnchor2 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor2")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor2")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor2, Object))
+                                                propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor2)
                                             Case 3
                                                 parent.OutControl.OutAnchor3 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor3")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor3")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor3, Object))
+                                                propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor3)
                                             Case 4
                                                 parent.OutControl.OutAnchor4 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor4")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor4")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor4, Object))
+                                                propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor4)
                                             Case 5
                                                 parent.OutControl.OutAnchor5 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor5")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor5")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor5, Object))
+                                                propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor5)
                                             Case 6
                                                 parent.OutControl.OutAnchor6 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor6")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor6")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor6, Object))
+                                                propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor6)
                                             Case 7
                                                 parent.OutControl.OutAnchor7 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor7")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor7")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor7, Object))
+                                                propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor7)
                                             Case 8
                                                 parent.OutControl.OutAnchor8 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor8")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor8")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor8, Object))
+                                                propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor8)
                                             Case 9
                                                 parent.OutControl.OutAnchor9 = Nothing
-                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor9")
+                                                Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor9")
                                                 If (propertyDescriptor Is Nothing) Then Exit Select
-                                                propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor9, Object))
+                                                propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor9)
                                         End Select
                                     ' This control is not yet in a numbered slot, so it is
                                     ' placed in the first empty one. If every numbered slot is
@@ -368,56 +364,56 @@ Public Class BaseGlyph
                                                 Select Case i
                                                     Case 0
                                                         parent.OutControl.OutAnchor = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor")
                                                         ' When the property is not found, the link is kept
                                                         ' but no descriptor write is made.
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor, Object))
+                                                        propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor)
                                                     Case 1
                                                         parent.OutControl.OutAnchor1 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor1")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor1")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor1, Object))
+                                                        propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor1)
                                                     Case 2
                                                         parent.OutControl.OutAnchor2 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor2")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor2")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor2, Object))
+                                                        propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor2)
                                                     Case 3
                                                         parent.OutControl.OutAnchor3 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor3")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor3")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor3, Object))
+                                                        propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor3)
                                                     Case 4
                                                         parent.OutControl.OutAnchor4 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor4")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor4")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor4, Object))
+                                                        propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor4)
                                                     Case 5
                                                         parent.OutControl.OutAnchor5 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor5")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor5")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor5, Object))
+                                                        propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor5)
                                                     Case 6
                                                         parent.OutControl.OutAnchor6 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor6")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor6")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor6, Object))
+                                                        propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor6)
                                                     Case 7
                                                         parent.OutControl.OutAnchor7 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor7")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor7")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor7, Object))
+                                                        propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor7)
                                                     Case 8
                                                         parent.OutControl.OutAnchor8 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor8")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor8")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor8, Object))
+                                                        propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor8)
                                                     Case 9
                                                         parent.OutControl.OutAnchor9 = control
-                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("OutAnchor9")
+                                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("OutAnchor9")
                                                         If (propertyDescriptor Is Nothing) Then Exit Select
-                                                        propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.OutAnchor9, Object))
+                                                        propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.OutAnchor9)
                                                 End Select
                                                 ' Stops after the first empty slot is filled, so one
                                                 ' mouse-up makes at most one link.
@@ -445,15 +441,15 @@ Public Class BaseGlyph
                                 Select Case True
                                     Case (parent.OutControl.MyOutAnchor(10) Is control)
                                         parent.OutControl.StopExAnchor = Nothing
-                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("StopExAnchor")
+                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("StopExAnchor")
                                         If (propertyDescriptor IsNot Nothing) Then
-                                            propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.StopExAnchor, Object))
+                                            propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.StopExAnchor)
                                         End If
                                     Case (parent.OutControl.MyOutAnchor(10) Is Nothing)
                                         parent.OutControl.StopExAnchor = control
-                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(CType(parent.OutControl, Object))("StopExAnchor")
+                                        Dim propertyDescriptor As PropertyDescriptor = TypeDescriptor.GetProperties(parent.OutControl)("StopExAnchor")
                                         If (propertyDescriptor IsNot Nothing) Then
-                                            propertyDescriptor.SetValue(CType(parent.OutControl, Object), CType(parent.OutControl.StopExAnchor, Object))
+                                            propertyDescriptor.SetValue(parent.OutControl, parent.OutControl.StopExAnchor)
                                         End If
 
                                 End Select

@@ -82,7 +82,7 @@ Imports SFC_Control.Dog
             '清除锚点文字再设置
             For i = 0 To ControlObj.Count - 1
                 If TypeOf (ControlObj(i)) Is SFC_Base Then
-                    With CType(ControlObj(i), SFC_Base)
+                    With ControlObj(i)
                         .InAnchorText.Clear()
                         .InAnchorColor.Clear()
                         .OutAnchorText.Clear()

@@ -144,7 +144,7 @@ Public Class SFC_TransmActTran
                         Case False
                             Select Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_Base
                                 Case True
-                                    Dim Target As SFC_Base = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_Base)
+                                    Dim Target As SFC_Base = MyOutAnchor(MyOutAnchor.Length - 1)
                                     OutState(MyOutAnchor.Length - 1) = StateType.Complete
                                     Select Case Num > Target.Num
                                         Case True
@@ -238,7 +238,7 @@ Public Class SFC_TransmActTran
                         Case False
                             Select Case TypeOf MyOutAnchor(OutAnchorNum) Is SFC_Base
                                 Case True
-                                    Dim Target As SFC_Base = CType(MyOutAnchor(OutAnchorNum), SFC_Base)
+                                    Dim Target As SFC_Base = MyOutAnchor(OutAnchorNum)
                                     OutState(OutAnchorNum) = StateType.Complete
                                     ' As above, only a lower-numbered target is fired immediately;
                                     ' a higher-numbered one is only marked Active.
