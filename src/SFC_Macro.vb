@@ -82,7 +82,7 @@ Imports System.ComponentModel
         Me.State = StateType.Active
 
         ' Without a nested panel, the macro completes within the same call.
-        If MacroPanl Is Nothing = False Then
+        If MacroPanl IsNot Nothing Then
 
             ' Each activation moves the nested chart on according to its run state. The macro
             ' stays Active until the chart reports ProStop.

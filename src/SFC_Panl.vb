@@ -247,7 +247,7 @@ Public Class SFC_Panl
         End If
 
         ' Setting Text invalidates again, so an unnamed panel is painted once more.
-        If Me.Text.Length = 0 Then Me.Text = Me.Name.ToString
+        If Me.Text.Length = 0 Then Me.Text = Me.Name
         ' While check errors exist, the bar shows the first one instead of the title.
         If ControlErr.Count = 0 Then
             TextSize = e.Graphics.MeasureString(Me.Text, Me.Font)
@@ -534,7 +534,7 @@ Public Class SFC_Panl
                             ' Each further label sits text height + 2 px higher. For 15 px text
                             ' the offsets are 0, -17, -34.
                             AnchorStart = New Point(c.InAnchorPos.X - 20, c.InAnchorPos.Y - (CInt(TextSize.Height) + 2) * i)
-                            TextRect.X = CInt(AnchorStart.X - TextSize.Width - 2 + 2)
+                            TextRect.X = CInt(AnchorStart.X - TextSize.Width)
                             TextRect.Y = CInt(AnchorStart.Y - TextSize.Height / 2 - 1)
                             TextRect.Width = CInt(TextSize.Width)
                             TextRect.Height = CInt(TextSize.Height + 2)

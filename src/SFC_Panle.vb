@@ -130,7 +130,7 @@ Imports SFC_Control.Dog
         End If
         ' Setting Text invalidates once more. After that Text is non-empty, so this does not
         ' repeat.
-        If Me.Text.Length = 0 Then Text = Me.Name.ToString
+        If Me.Text.Length = 0 Then Text = Me.Name
         Dim Size As SizeF
         ' The bar height is measured from whatever is drawn in it, which is the first error if
         ' there is one.
@@ -228,7 +228,7 @@ Imports SFC_Control.Dog
                         End Select
                         ' The target lies at or below the source, so the route goes down, across
                         ' and down again.
-                        If 1 = If(c.OutAnchorPos.Y <= c2.InAnchorPos.Y, 1, 0) Then
+                        If c.OutAnchorPos.Y <= c2.InAnchorPos.Y Then
                             Path?.Dispose()
                             Path = New GraphicsPath          '路径
                             PointList.Clear()
@@ -424,9 +424,8 @@ Imports SFC_Control.Dog
                             ' Labels stack upward by the rounded text height plus 2. For example,
                             ' a height of 13.6 gives rows at Y, Y-16 and Y-32.
                             StartPoint = New Point(c.InAnchorPos.X - 20, c.InAnchorPos.Y - (CInt(Size.Height) + 2) * i)
-                            ' This simplifies to StartPoint.X - Size.Width, so the box's right
-                            ' edge meets the right-aligned text end.
-                            XRes.X = StartPoint.X - Size.Width - 2 + 2
+                            ' The box's right edge meets the right-aligned text end.
+                            XRes.X = StartPoint.X - Size.Width
                             XRes.Y = StartPoint.Y - Size.Height / 2 - 1
                             XRes.Width = Size.Width
                             XRes.Height = Size.Height + 2
@@ -473,7 +472,7 @@ Imports SFC_Control.Dog
                             Dim XRes As Rectangle
                             Dim StartPoint As Point
                             StartPoint = New Point(c.OutAnchorPos.X - 20, c.OutAnchorPos.Y + (CInt(Size.Height) + 2) * i)
-                            XRes.X = StartPoint.X - Size.Width - 2 + 2
+                            XRes.X = StartPoint.X - Size.Width
                             XRes.Y = StartPoint.Y - Size.Height / 2 - 1
                             XRes.Width = Size.Width
                             XRes.Height = Size.Height + 2
@@ -637,7 +636,7 @@ Imports SFC_Control.Dog
                                         .State = SFC_Base.StateType.Err
                                         ControlErr.Add("<" & .Text & ">输出锚点没有设置链接控件")
                                         Flag = False
-                                    ElseIf 1 = If(.MyOutAnchor(j) Is Nothing, 0, 1) Then
+                                    ElseIf .MyOutAnchor(j) IsNot Nothing Then
                                         Exit For
                                     End If
                                 Next
@@ -654,7 +653,7 @@ Imports SFC_Control.Dog
                                         .State = SFC_Base.StateType.Err
                                         ControlErr.Add("<" & .Text & ">输出锚点没有设置")
                                         Flag = False
-                                    ElseIf 1 = If(.MyOutAnchor(j) Is Nothing, 0, 1) Then
+                                    ElseIf .MyOutAnchor(j) IsNot Nothing Then
                                         Exit For
                                     End If
                                 Next

@@ -100,61 +100,48 @@ Public Class SFC_TransmActTran
             State = StateType.Complete
             For InAnchorNum As Integer = 0 To InAnchor.Count - 1
                 For OutAnchorNum As Integer = 0 To InAnchor(InAnchorNum).MyOutAnchor.Length - 1
-                    Select Case InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is Nothing
-                        Case False
-                            Select Case InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is Me
-                                Case True
-                                    InAnchor(InAnchorNum).OutState(OutAnchorNum) = StateType.Idle
-                                    Continue For
-                            End Select
-                            Select Case TypeOf InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is SFC_Base
-                                Case True
-                                    InAnchor(InAnchorNum).OutState(OutAnchorNum) = StateType.Idle
-                                    InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum).State = StateType.Idle
-                            End Select
-                    End Select
+                    If InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) IsNot Nothing Then
+                        If InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is Me Then
+                            InAnchor(InAnchorNum).OutState(OutAnchorNum) = StateType.Idle
+                            Continue For
+                        End If
+                        If TypeOf InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is SFC_Base Then
+                            InAnchor(InAnchorNum).OutState(OutAnchorNum) = StateType.Idle
+                            InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum).State = StateType.Idle
+                        End If
+                    End If
                 Next
             Next
             ' Specific types are tested before SFC_Base. A target of none of these types is left
             ' untouched.
-            Select Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_TransmAction
-                Case True
-                    Dim Target As SFC_TransmAction = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_TransmAction)
-                    OutState(MyOutAnchor.Length - 1) = StateType.Complete
-                    ' A target numbered below this node is fired at once. For example, with Num 5
-                    ' and Target.Num 3, OnActive runs now. With Target.Num 7 the target is only marked
-                    ' Active.
-                    Select Case Num > Target.Num
-                        Case True
-                            Target.OnActive()
-                        Case False
-                            Target.State = StateType.Active
-                    End Select
-                Case False
-                    Select Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_TransmActTran
-                        Case True
-                            Dim Target As SFC_TransmActTran = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_TransmActTran)
-                            OutState(MyOutAnchor.Length - 1) = StateType.Complete
-                            Select Case Num > Target.Num
-                                Case True
-                                    Target.OnActive()
-                                Case False
-                                    Target.State = StateType.Active
-                            End Select
-                        Case False
-                            Select Case TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_Base
-                                Case True
-                                    Dim Target As SFC_Base = MyOutAnchor(MyOutAnchor.Length - 1)
-                                    OutState(MyOutAnchor.Length - 1) = StateType.Complete
-                                    Select Case Num > Target.Num
-                                        Case True
-                                            Target.OnActive()
-                                        Case False
-                                            Target.State = StateType.Active
-                                    End Select
-                            End Select
-                    End Select
-            End Select
+            If TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_TransmAction Then
+                Dim Target As SFC_TransmAction = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_TransmAction)
+                OutState(MyOutAnchor.Length - 1) = StateType.Complete
+                ' A target numbered below this node is fired at once. For example, with Num 5
+                ' and Target.Num 3, OnActive runs now. With Target.Num 7 the target is only marked
+                ' Active.
+                If Num > Target.Num Then
+                    Target.OnActive()
+                Else
+                    Target.State = StateType.Active
+                End If
+            ElseIf TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_TransmActTran Then
+                Dim Target As SFC_TransmActTran = CType(MyOutAnchor(MyOutAnchor.Length - 1), SFC_TransmActTran)
+                OutState(MyOutAnchor.Length - 1) = StateType.Complete
+                If Num > Target.Num Then
+                    Target.OnActive()
+                Else
+                    Target.State = StateType.Active
+                End If
+            ElseIf TypeOf MyOutAnchor(MyOutAnchor.Length - 1) Is SFC_Base Then
+                Dim Target As SFC_Base = MyOutAnchor(MyOutAnchor.Length - 1)
+                OutState(MyOutAnchor.Length - 1) = StateType.Complete
+                If Num > Target.Num Then
+                    Target.OnActive()
+                Else
+                    Target.State = StateType.Active
+                End If
+            End If
             ' Predecessors are cleared only after the stop target has been activated.
             For InAnchorNum As Integer = 0 To InAnchor.Count - 1
                 InAnchor(InAnchorNum).State = StateType.Idle
@@ -170,22 +157,19 @@ Public Class SFC_TransmActTran
         State = StateType.TransmDown
         For InAnchorNum As Integer = 0 To InAnchor.Count - 1
             For OutAnchorNum As Integer = 0 To InAnchor(InAnchorNum).MyOutAnchor.Length - 1
-                Select Case InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is Nothing
-                    Case False
-                        ' This check must come before the SFC_Base test. This node is itself an
-                        ' SFC_Base, and without this check its TransmDown state would be
-                        ' overwritten with Idle.
-                        Select Case InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is Me
-                            Case True
-                                InAnchor(InAnchorNum).OutState(OutAnchorNum) = StateType.Idle
-                                Continue For
-                        End Select
-                        Select Case TypeOf InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is SFC_Base
-                            Case True
-                                InAnchor(InAnchorNum).OutState(OutAnchorNum) = StateType.Idle
-                                InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum).State = StateType.Idle
-                        End Select
-                End Select
+                If InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) IsNot Nothing Then
+                    ' This check must come before the SFC_Base test. This node is itself an
+                    ' SFC_Base, and without this check its TransmDown state would be
+                    ' overwritten with Idle.
+                    If InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is Me Then
+                        InAnchor(InAnchorNum).OutState(OutAnchorNum) = StateType.Idle
+                        Continue For
+                    End If
+                    If TypeOf InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum) Is SFC_Base Then
+                        InAnchor(InAnchorNum).OutState(OutAnchorNum) = StateType.Idle
+                        InAnchor(InAnchorNum).MyOutAnchor(OutAnchorNum).State = StateType.Idle
+                    End If
+                End If
             Next
         Next
         For InAnchorNum As Integer = 0 To InAnchor.Count - 1
@@ -202,55 +186,43 @@ Public Class SFC_TransmActTran
         State = StateType.Complete
         ' Length - 2 leaves out the stop slot. MyOutAnchor must have at least one element.
         For OutAnchorNum As Integer = 0 To Me.MyOutAnchor.Length - 2
-            Select Case TypeOf MyOutAnchor(OutAnchorNum) Is SFC_TransmAction
-                Case True
-                    Dim Target As SFC_TransmAction = CType(MyOutAnchor(OutAnchorNum), SFC_TransmAction)
-                    OutState(OutAnchorNum) = StateType.Complete
-                    Select Case Num > Target.Num
-                        Case True
-                            Target.OnActive()
-                            ' If the fired action finished at once, the remaining output slots are
-                            ' not visited.
-                            Select Case Target.State = StateType.Complete
-                                Case True
-                                    Exit Sub
-                            End Select
-                        Case False
-                            Target.State = StateType.Active
-                    End Select
-                Case False
-                    Select Case TypeOf MyOutAnchor(OutAnchorNum) Is SFC_TransmActTran
-                        Case True
-                            Dim Target As SFC_TransmActTran = CType(MyOutAnchor(OutAnchorNum), SFC_TransmActTran)
-                            OutState(OutAnchorNum) = StateType.Complete
-                            Select Case Num > Target.Num
-                                Case True
-                                    Target.OnActive()
-                                    ' If the fired node entered its upward pass, the remaining
-                                    ' output slots are not visited.
-                                    Select Case Target.State = StateType.TransmUp
-                                        Case True
-                                            Exit Sub
-                                    End Select
-                                Case False
-                                    Target.State = StateType.Active
-                            End Select
-                        Case False
-                            Select Case TypeOf MyOutAnchor(OutAnchorNum) Is SFC_Base
-                                Case True
-                                    Dim Target As SFC_Base = MyOutAnchor(OutAnchorNum)
-                                    OutState(OutAnchorNum) = StateType.Complete
-                                    ' As above, only a lower-numbered target is fired immediately;
-                                    ' a higher-numbered one is only marked Active.
-                                    Select Case Num > Target.Num
-                                        Case True
-                                            Target.OnActive()
-                                        Case False
-                                            Target.State = StateType.Active
-                                    End Select
-                            End Select
-                    End Select
-            End Select
+            If TypeOf MyOutAnchor(OutAnchorNum) Is SFC_TransmAction Then
+                Dim Target As SFC_TransmAction = CType(MyOutAnchor(OutAnchorNum), SFC_TransmAction)
+                OutState(OutAnchorNum) = StateType.Complete
+                If Num > Target.Num Then
+                    Target.OnActive()
+                    ' If the fired action finished at once, the remaining output slots are
+                    ' not visited.
+                    If Target.State = StateType.Complete Then
+                        Exit Sub
+                    End If
+                Else
+                    Target.State = StateType.Active
+                End If
+            ElseIf TypeOf MyOutAnchor(OutAnchorNum) Is SFC_TransmActTran Then
+                Dim Target As SFC_TransmActTran = CType(MyOutAnchor(OutAnchorNum), SFC_TransmActTran)
+                OutState(OutAnchorNum) = StateType.Complete
+                If Num > Target.Num Then
+                    Target.OnActive()
+                    ' If the fired node entered its upward pass, the remaining
+                    ' output slots are not visited.
+                    If Target.State = StateType.TransmUp Then
+                        Exit Sub
+                    End If
+                Else
+                    Target.State = StateType.Active
+                End If
+            ElseIf TypeOf MyOutAnchor(OutAnchorNum) Is SFC_Base Then
+                Dim Target As SFC_Base = MyOutAnchor(OutAnchorNum)
+                OutState(OutAnchorNum) = StateType.Complete
+                ' As above, only a lower-numbered target is fired immediately;
+                ' a higher-numbered one is only marked Active.
+                If Num > Target.Num Then
+                    Target.OnActive()
+                Else
+                    Target.State = StateType.Active
+                End If
+            End If
         Next
     End Sub
 

@@ -54,9 +54,7 @@ Public Class SFC_TransmAction
 
             For i As Integer = 0 To InAnchor.Count - 1
 
-                If InAnchor.Item(i).State = StateType.Complete Then
-
-                ElseIf InAnchor.Item(i).State <> StateType.Complete Then
+                If InAnchor.Item(i).State <> StateType.Complete Then
 
                     Exit Sub
 
