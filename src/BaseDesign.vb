@@ -61,7 +61,7 @@ Public Class BaseGlyph
     Public Overrides ReadOnly Property Bounds As Rectangle
         Get
             Dim p = behaviorSvc.ControlToAdornerWindow(control)
-            Return New Rectangle(p.X + control.MainRegion.X + control.MainRegion.Width - 8, p.Y + control.MainRegion.Y, 8, 8)
+            Return New Rectangle(p.X + control.MainRegion.X + control.MainRegion.Width - SFC_Base.AnchorWidth, p.Y + control.MainRegion.Y, SFC_Base.AnchorWidth, SFC_Base.AnchorWidth)
         End Get
     End Property
     ''' <summary>
@@ -203,10 +203,10 @@ Public Class BaseGlyph
         Select Case True
             Case control.IsInSelect
                 Dim p = behaviorSvc.ControlToAdornerWindow(control)
-                e.Graphics.FillEllipse(Brushes.Green, New Rectangle(p.X + control.InAnchorRegion.X, p.Y + control.InAnchorRegion.Y, 8, 8))
+                e.Graphics.FillEllipse(Brushes.Green, New Rectangle(p.X + control.InAnchorRegion.X, p.Y + control.InAnchorRegion.Y, SFC_Base.AnchorWidth, SFC_Base.AnchorWidth))
             Case control.IsOutSelect
                 Dim p = behaviorSvc.ControlToAdornerWindow(control)
-                e.Graphics.FillEllipse(Brushes.BlueViolet, New Rectangle(p.X + control.OutAnchorRegion.X, p.Y + control.OutAnchorRegion.Y, 8, 8))
+                e.Graphics.FillEllipse(Brushes.BlueViolet, New Rectangle(p.X + control.OutAnchorRegion.X, p.Y + control.OutAnchorRegion.Y, SFC_Base.AnchorWidth, SFC_Base.AnchorWidth))
         End Select
     End Sub
 

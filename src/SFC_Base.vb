@@ -736,9 +736,9 @@ Imports System.ComponentModel.Design
             Select Case Type
                 Case ControlType.Init
                 Case Else
-                    ' Width / 2 - 4 centres the 8-pixel anchor, which is 46 for width 100. Init
+                    ' This centres the 8-pixel anchor: 46 for width 100. Init
                     ' gets an empty rectangle, so Contains is always false for its input.
-                    R.X = Width / 2 - 4
+                    R.X = Width / 2 - AnchorWidth / 2
                     R.Y = 0
                     R.Width = AnchorWidth
                     R.Height = AnchorWidth
@@ -758,7 +758,7 @@ Imports System.ComponentModel.Design
             Select Case Type
                 Case ControlType.Finish, ControlType.ProFinish
                 Case Else
-                    R.X = Width / 2 - 4
+                    R.X = Width / 2 - AnchorWidth / 2
                     ' The extra -1 keeps the circle inside the last pixel row. For an Action of
                     ' height 58, Y = 49.
                     R.Y = Height - AnchorWidth - 1
@@ -785,9 +785,9 @@ Imports System.ComponentModel.Design
                     R.Height = TextHeight
                 Case ControlType.Finish, ControlType.ProFinish, ControlType.Action, ControlType.ActionTransm, ControlType.Macro
                     R.X = 0
-                    ' 12 = AnchorWidth + AnchorLineLength, the input anchor and its stub above the
-                    ' body. Init has no input anchor, so its body starts at 0.
-                    R.Y = 12
+                    ' 12: the input anchor and its stub above the body. Init has no input anchor,
+                    ' so its body starts at 0.
+                    R.Y = AnchorWidth + AnchorLineLength
                     R.Width = TotalWidth
                     R.Height = TextHeight
                 Case ControlType.TransmAction, ControlType.TranActionTran
@@ -816,7 +816,7 @@ Imports System.ComponentModel.Design
                     ' Two pixels below the body's top edge: 12 + 2 = 14, or 32 + 2 = 34 for
                     ' transmission-first types. Init has no upper mark and gets an empty
                     ' rectangle.
-                    R.Y = 14
+                    R.Y = AnchorWidth + AnchorLineLength + 2
                     R.Width = TotalWidth
                     R.Height = MarkWidth
                 Case ControlType.TransmAction, ControlType.TranActionTran
@@ -1350,7 +1350,7 @@ Imports System.ComponentModel.Design
                     RA.X = OutAnchorRegion.X
                     RA.Y = OutAnchorRegion.Y
                     P.X = TotalWidth / 2
-                    P.Y = RA.Y - 4
+                    P.Y = RA.Y - AnchorLineLength
                     P2.X = TotalWidth / 2
                     P2.Y = P.Y + AnchorLineLength
                     If StopExAnchor IsNot Nothing Then

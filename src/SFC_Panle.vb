@@ -306,11 +306,11 @@ Imports SFC_Control.Dog
                             c.OutAnchorColor.Add(P.Color)
                             c2.InAnchorText.Add(c.Text)
                             c2.InAnchorColor.Add(P.Color)
-                            If 0 = c.OutDirSelect Then
+                            If c.OutDirSelect = SFC_Base.LineType.Left Then
                                 Dim StartPoint As PointF     '起始点
                                 Dim MovePoint As PointF      '移动点
                                 Dim ResPoint As PointF       '结果点
-                                ' With direction 0 the stub runs left from X-4 to X-20. The arrow
+                                ' With LineType.Left the stub runs left from X-4 to X-20. The arrow
                                 ' tip is at X-20 and its sides run 12 px back at plus and minus 20
                                 ' degrees, so it points away from the step. For example, the sides
                                 ' end at about (+11.3, ±4.1) from the tip.
@@ -375,7 +375,7 @@ Imports SFC_Control.Dog
                             Exit For
                         End If
                     Next
-                    If 0 = c.InDirSelect Then
+                    If c.InDirSelect = SFC_Base.LineType.Left Then
                         ' The tip is at X-4 and the sides point left, so the arrow points into the
                         ' anchor.
                         StartPoint = New PointF(c.InAnchorPos.X - 4, c.InAnchorPos.Y)
@@ -419,7 +419,7 @@ Imports SFC_Control.Dog
                 End If
                 For i As Integer = 0 To c.InAnchorText.Count - 1
                     Using P = New Pen(c.InAnchorColor(i))
-                        If 0 = c.InDirSelect Then
+                        If c.InDirSelect = SFC_Base.LineType.Left Then
                             Dim XRes As Rectangle
                             ' Labels stack upward by the rounded text height plus 2. For example,
                             ' a height of 13.6 gives rows at Y, Y-16 and Y-32.
@@ -468,7 +468,7 @@ Imports SFC_Control.Dog
                 For i As Integer = 0 To c.OutAnchorText.Count - 1
                     Dim Size = Graphics.MeasureString(c.OutAnchorText.Item(i), c.Font)
                     Using P = New Pen(c.OutAnchorColor(i))
-                        If 0 = c.OutDirSelect Then
+                        If c.OutDirSelect = SFC_Base.LineType.Left Then
                             Dim XRes As Rectangle
                             Dim StartPoint As Point
                             StartPoint = New Point(c.OutAnchorPos.X - 20, c.OutAnchorPos.Y + (CInt(Size.Height) + 2) * i)
