@@ -122,7 +122,7 @@ Public Class BaseGlyph
                     ' The pointer over an in-anchor only becomes the link target while a drag
                     ' from an out-anchor is pending. MouseLoc is converted to the panel's
                     ' coordinates.
-                    If Not (parent.OutControl Is Nothing) Then
+                    If parent.OutControl IsNot Nothing Then
                         parent.InControl = control
                         Dim adorner = behaviorSvc.ControlToAdornerWindow(control.Parent)
                         parent.MouseLoc.X = p.X - adorner.X
@@ -140,7 +140,7 @@ Public Class BaseGlyph
                 Case Else
                     If (TypeOf (control.Parent) Is SFC_Panle) Then
                         Dim parent = CType(control.Parent, SFC_Panle)
-                        If Not (parent.OutControl Is Nothing) Then
+                        If parent.OutControl IsNot Nothing Then
 
                             ' The loop runs one step past the last index on purpose. Reaching
                             ' index = Count means no sibling's in-anchor is under the pointer,
@@ -285,7 +285,7 @@ Public Class BaseGlyph
                             ' A link is only made or removed when a drag began on an
                             ' out-anchor (OutControl) and the pointer ended on an in-anchor
                             ' (InControl).
-                            If (Not parent.InControl Is Nothing AndAlso Not parent.OutControl Is Nothing) Then
+                            If parent.InControl IsNot Nothing AndAlso parent.OutControl IsNot Nothing Then
                                 ' IndexOf returns -1 when this control is not linked from
                                 ' OutControl. That falls to Case Else, which adds a new link.
                                 Dim index = Array.IndexOf(parent.OutControl.MyOutAnchor, control)
@@ -433,7 +433,7 @@ Public Class BaseGlyph
                     Case MouseButtons.Right
                         If (TypeOf (control.Parent) Is SFC_Panle) Then
                             Dim parent = CType(control.Parent, SFC_Panle)
-                            If (Not parent.InControl Is Nothing AndAlso Not parent.OutControl Is Nothing) Then
+                            If parent.InControl IsNot Nothing AndAlso parent.OutControl IsNot Nothing Then
                                 ' The right button toggles the StopExAnchor link. If slot 10
                                 ' holds this control, it is cleared. If slot 10 is empty, it
                                 ' is set to this control. If it holds another control, nothing

@@ -205,7 +205,7 @@ Imports SFC_Control.Dog
             Dim PointList As New List(Of PointF)    '路径点集合
             For i As Integer = 0 To c.MyOutAnchor.Length - 1  '输出锚点
                 Dim n As Integer = c.MyOutAnchor.Length - 1 - i
-                If Not c.MyOutAnchor(n) Is Nothing AndAlso Not TypeOf (c.MyOutAnchor(n)) Is SFC_Init Then
+                If c.MyOutAnchor(n) IsNot Nothing AndAlso Not TypeOf c.MyOutAnchor(n) Is SFC_Init Then
                     Dim LineWidth As Integer = 5
                     Dim c2 As SFC_Base = c.MyOutAnchor(n)
                     Dim LineColor As Color
@@ -630,7 +630,7 @@ Imports SFC_Control.Dog
                             Case SFC_Base.ControlType.Init
                                 ' A step passes only if one of its out anchors before the last two
                                 ' is connected. Reaching index Length-2 counts as none set. For
-                                ' example, with 12 anchors only indices 0 to 9 are searched.
+                                ' example, of the 11 slots only 0 to 8 are searched.
                                 For j As Integer = 0 To .MyOutAnchor.Length - 2
                                     If j = .MyOutAnchor.Length - 2 Then
                                         .State = SFC_Base.StateType.Err
